@@ -16,7 +16,7 @@ Public Class siparis
     Public Shared ozkodacklist5 As New List(Of String)
     Public Shared girismagazaid As String = ""
     Public Shared colonindexstr(19) As Integer
-    Public Shared siparisisilmebutonu As String = ""
+    Public siparisisilmebutonu As String = ""
     Public Shared ordervalue(4) As String
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

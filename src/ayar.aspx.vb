@@ -26,7 +26,7 @@ Public Class ayar
             sqloku()
             fiyattanimoku()
         End If
-        girisbilgi = "<i class=""fa fa-user fa-fw"" style=""color: #ff6a00;""></i>" + HttpUtility.HtmlEncode(Request.Cookies("fenmeto")("user")) + "<br /><i class=""fa fa-home fa-fw"" style=""color: #ff6a00;""></i>" + HttpUtility.HtmlEncode(Request.Cookies("fenmeto")("mgzack"))
+        girisbilgi = "<i class=""fa fa-user fa-fw"" style=""color: #ff6a00;""></i>" + HttpUtility.HtmlEncode(Request.Cookies("evimcerez")("user")) + "<br /><i class=""fa fa-home fa-fw"" style=""color: #ff6a00;""></i>" + HttpUtility.HtmlEncode(Request.Cookies("evimcerez")("mgzack"))
     End Sub
     Sub menuayarla()
         Dim baglanti As New SqlClient.SqlConnection
@@ -36,11 +36,11 @@ Public Class ayar
         baglanti.Open()
         komut.Connection = baglanti
         komut.CommandText = "Select * From KULLANICI WHERE id=@id"
-        komut.Parameters.AddWithValue("@id", If(Request.Cookies("fenmeto")("girisid"), ""))
+        komut.Parameters.AddWithValue("@id", If(Request.Cookies("evimcerez")("girisid"), ""))
         oku = komut.ExecuteReader
         While oku.Read
             If Mid(oku("YETKI").ToString(), 3, 1) <> "1" Then
-                Dim aCookie As New HttpCookie("fenmeto")
+                Dim aCookie As New HttpCookie("evimcerez")
                 aCookie.Values("giris") = ""
                 aCookie.Values("girisid") = ""
                 aCookie.Values("giriskul") = ""
@@ -63,8 +63,8 @@ Public Class ayar
                 menustr += "<li><a href=""ayar.aspx""><i class=""glyphicon glyphicon-cog"" style=""color: #ff6a00;""></i>&nbsp;&nbsp;Ayarlar</a></li>"
             End If
 
-            If InStr(oku("MGZ").ToString(), "-" & Request.Cookies("fenmeto")("mgz") & "-") <= 0 Then
-                Dim aCookie As New HttpCookie("fenmeto")
+            If InStr(oku("MGZ").ToString(), "-" & Request.Cookies("evimcerez")("mgz") & "-") <= 0 Then
+                Dim aCookie As New HttpCookie("evimcerez")
                 aCookie.Values("giris") = ""
                 aCookie.Values("girisid") = ""
                 aCookie.Values("giriskul") = ""

@@ -1,0 +1,20 @@
+Namespace My.Resources
+    Friend Module Resources
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If resourceMan Is Nothing Then
+                    resourceMan = New Global.System.Resources.ResourceManager("ElreVo.Resources", GetType(Resources).Assembly)
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        Friend ReadOnly Property tirnak() As String
+            Get
+                Return ResourceManager.GetString("tirnak")
+            End Get
+        End Property
+    End Module
+End Namespace

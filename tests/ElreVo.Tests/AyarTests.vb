@@ -1,0 +1,46 @@
+Imports Xunit
+
+' J16: the administrator's settings page.
+Public Class AyarTests
+
+    <Fact>
+    Public Sub J16_Ayarlar_kaydedilir_geri_okunur_ve_yeni_kullanici_girer()
+        Dim s = YoneticiAyarda()
+        Dim sayfa = s.Getir("ayar.aspx")
+        Assert.EndsWith("/ayar.aspx", s.SonAdres)
+        Dim alanlar = Site.FormAlanlari(sayfa)
+        Assert.Contains(New KeyValuePair(Of String, String)("user1", "YONETICI"), alanlar)
+        Assert.Contains(New KeyValuePair(Of String, String)("satisfiyattex", "2"), alanlar)
+        sayfa = s.Gonder("ayar.aspx", sayfa, "kaydetButton", New Dictionary(Of String, String) From {
+            {"mgz3", "DEPO"}, {"user3", "SEVKİYAT"}, {"pas3", "3333"}, {"yetkilist3$0", "1"}, {"mgzlist3$1", "2"}, {"listesatir", "25"}})
+        alanlar = Site.FormAlanlari(sayfa)
+        For Each beklenen In {("mgz3", "DEPO"), ("user3", "SEVKİYAT"), ("pas3", "3333"), ("yetkilist3$0", "1"), ("mgzlist3$1", "2"), ("listesatir", "25"), ("user1", "YONETICI")}
+            Assert.Contains(New KeyValuePair(Of String, String)(beklenen.Item1, beklenen.Item2), alanlar)
+        Next
+        Assert.DoesNotContain(alanlar, Function(a) a.Key = "yetkilist3$1")
+        Dim yeni = Site.Girisli("SEVKİYAT", "3333", "2")
+        Dim ana = yeni.Getir("Default.aspx")
+        Assert.Contains("href=""Siparis.aspx""", ana)
+        Assert.DoesNotContain("href=""Satinalma.aspx""", ana)
+        Assert.Contains("ŞUBE", ana)
+        Assert.Contains("DEPO", yeni.Getir("Siparis.aspx"))
+        yeni.Getir("Satinalma.aspx")
+        Assert.EndsWith("/Giris.aspx", yeni.SonAdres)
+    End Sub
+
+    <Fact>
+    Public Sub J16_Yonetici_oturumu_olmadan_ya_da_yetki3_olmadan_ayarlara_girilmez()
+        Dim s = Site.Girisli("YONETICI", "1234")
+        s.Getir("ayar.aspx")
+        Assert.EndsWith("/ayargiris.aspx", s.SonAdres)
+        Dim y = YoneticiAyarda()
+        Assert.EndsWith("/ayar.aspx", y.SonAdres)
+        y.Gonder("ayar.aspx", y.Getir("ayar.aspx"), "cikisbutton", New Dictionary(Of String, String))
+        Assert.EndsWith("/Default.aspx", y.SonAdres)
+        y.Getir("ayar.aspx")
+        Assert.EndsWith("/ayargiris.aspx", y.SonAdres)
+        Dim kasa = Kasa2()
+        kasa.Gonder("ayargiris.aspx", kasa.Getir("ayargiris.aspx"), "Button1", New Dictionary(Of String, String) From {{"password", "1234"}})
+        Assert.EndsWith("/Giris.aspx", kasa.SonAdres)
+    End Sub
+End Class
