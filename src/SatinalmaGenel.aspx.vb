@@ -36,7 +36,7 @@ Public Class SatinalmaGenel
         menuayarla()
         magazayukle()
 
-        colonvisiblestr = ReadINI("colonvisible-" & Request.Cookies("evimcerez")("girisid"), "Satinalma", System.Web.HttpContext.Current.Server.MapPath("~") & "\setting.ini")
+        colonvisiblestr = ReadINI("colonvisible-" & Request.Cookies("evimcerez")("girisid"), "SatinalmaGenel", System.Web.HttpContext.Current.Server.MapPath("~") & "\setting.ini")
         If colonvisiblestr = "" Then colonvisiblestr = "111111111111111111111111111111111111111111111111111111"
         If IsPostBack = False Then
             TableColonListYukle() : ozelkodyukle()
@@ -885,8 +885,8 @@ Public Class SatinalmaGenel
         For i As Integer = 0 To tablecolonlist.Items.Count - 1
             If tablecolonlist.Items(i).Selected = True Then colonandstr = colonandstr & "1" Else colonandstr = colonandstr & "0"
         Next
-        WriteINI("colonvisible-" & Request.Cookies("evimcerez")("girisid"), "Satinalma", colonandstr, System.Web.HttpContext.Current.Server.MapPath("~") & "\setting.ini")
-        Response.Redirect("Satinalma.aspx")
+        WriteINI("colonvisible-" & Request.Cookies("evimcerez")("girisid"), "SatinalmaGenel", colonandstr, System.Web.HttpContext.Current.Server.MapPath("~") & "\setting.ini")
+        Response.Redirect("SatinalmaGenel.aspx")
     End Sub
     <WebMethod()>
     Public Shared Function BarkodKodAckAramaData(barkodkodack As String) As String

@@ -118,12 +118,13 @@ function secilenurunler() {
     cagir('StokKodAckAramaTamam', [kodlar.join(',')], function () { pencere('urunpencere', false); listeyukle(); });
 }
 
-// A barcode hit goes into the list at once; then its line gets the amount (and note) typed for it.
+// A barcode hit goes into the list at once; then its line (just added, else already in the list) gets the amount.
 function barkodekle(kod, kaydet) {
+    var bul = function (liste) { return liste.filter(function (r) { return r.KOD === kod; })[0]; };
     cagir('StokKodAckAramaTamam', [kod], function () {
         listeyukle(function (eklenenler) {
-            var satir = eklenenler.filter(function (r) { return r.KOD === kod; })[0];
-            if (satir) { kaydet(satir.ID); }
+            if (bul(eklenenler)) { kaydet(bul(eklenenler).ID); return; }
+            listeyukle(function (tum) { if (bul(tum)) { kaydet(bul(tum).ID); } else { mesaj(kod + ' listede yok.'); } });
         });
     });
 }

@@ -47,4 +47,16 @@ Public Class SatinalmaGenelTests
         Assert.Null(Satir(s, "Siparis.aspx", "TM002"))
         Assert.Equal(2, Liste(s, "SatinalmaGenel.aspx").Count)
     End Sub
+
+    <Fact>
+    Public Sub J14_Kolon_secimi_genel_sayfaya_kaydedilir_satinalmayi_degistirmez()
+        Dim s = Site.Girisli("YONETICI", "1234")
+        Dim sayfa = s.Gonder("SatinalmaGenel.aspx", s.Getir("SatinalmaGenel.aspx"), "TableColonAyarTamamButon", New Dictionary(Of String, String) From {{"tablecolonlist$2", Nothing}})
+        Assert.EndsWith("/SatinalmaGenel.aspx", s.SonAdres)
+        Assert.DoesNotContain("data: 'BIRIM'", sayfa)
+        Dim satinalma = s.Getir("Satinalma.aspx")
+        Assert.Contains("data: 'SIPMIKTAR'", satinalma)
+        Assert.Contains("data: 'BIRIM'", satinalma)
+        s.Gonder("SatinalmaGenel.aspx", sayfa, "TableColonAyarTamamButon", New Dictionary(Of String, String) From {{"tablecolonlist$2", "Birim"}})
+    End Sub
 End Class
