@@ -1217,8 +1217,11 @@ Public Class Satinalma
             sqlcmd.Parameters.AddWithValue("@CINSI", If(cinsi, ""))
             sqlcmd.Parameters.AddWithValue("@MIKTAR", If(miktar, ""))
             sqlcmd.ExecuteNonQuery()
+            sqlcmd.CommandText = "UPDATE SIPARIS SET CONT=@CONT WHERE ID=(SELECT MAX(ID) FROM SIPARIS WHERE KOD=@KOD)"
+            sqlcmd.Parameters.AddWithValue("@CONT", CStr(Now))
+            sqlcmd.ExecuteNonQuery()
             sqlconn.Close()
-            HttpContext.Current.Session("urungirisurunkod") = kod
+            HttpContext.Current.Session("urungirisurunkod") = sqlcmd.Parameters("@CONT").Value
             Return "ok"
         Catch
             sqlconn.Close()

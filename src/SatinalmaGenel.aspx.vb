@@ -1131,9 +1131,12 @@ Public Class SatinalmaGenel
             komut_rst.Parameters.AddWithValue("@KOD", kod & "")
             komut_rst.Parameters.AddWithValue("@CINSI", cinsi & "")
             komut_rst.ExecuteNonQuery()
+            komut_rst.CommandText = "UPDATE ALIM SET CONT=@CONT WHERE ID=(SELECT MAX(ID) FROM ALIM WHERE KOD=@KOD)"
+            komut_rst.Parameters.AddWithValue("@CONT", CStr(Now))
+            komut_rst.ExecuteNonQuery()
 
             baglan_rst.Close()
-            System.Web.HttpContext.Current.Session("urungirisurunkodgenel") = kod
+            System.Web.HttpContext.Current.Session("urungirisurunkodgenel") = komut_rst.Parameters("@CONT").Value
 
 
         Catch

@@ -65,6 +65,7 @@ Class Catalog
         conn = New SqliteConnection("Data Source=" & file & ";Pooling=False")
         conn.Open()
         conn.CreateFunction(Of Object, Object, Object)("FORMAT", AddressOf TSql.Format, True)
+        conn.CreateFunction(Of Object, String, String, Object)("TO_NUMBER", AddressOf TSql.ToNumber, True)
         conn.CreateCollation("Turkish_CI_AS", Function(a, b) String.Compare(a, b, Tr, CompareOptions.IgnoreCase))
         Using cmd = conn.CreateCommand()
             cmd.CommandText = "PRAGMA busy_timeout=5000"
@@ -129,7 +130,7 @@ Class Catalog
                 Dim res As New StmtResult
                 results.Add(res)
                 Try
-                    Dim st = TSql.Translate(part, AddressOf NonIdentityColumns)
+                    Dim st = TSql.Translate(part, AddressOf TableColumns)
                     res.Verb = st.Verb
                     If st.Verb = "SET" Then Continue For ' session options: nothing to do here
                     Using cmd = conn.CreateCommand()
@@ -160,7 +161,8 @@ Class Catalog
                     Dim msg = Text.RegularExpressions.Regex.Replace(ex.Message, "^SQLite Error \d+: '(.*)'\.$", "$1", Text.RegularExpressions.RegexOptions.Singleline)
                     res.ErrorMessage = msg
                     res.ErrorNumber = If(msg.StartsWith("no such table"), 208, If(msg.StartsWith("no such column"), 207,
-                        If(msg.Contains("syntax error"), 102, If(msg.StartsWith("UNIQUE constraint"), 2627, 50000))))
+                        If(msg.Contains("syntax error"), 102, If(msg.StartsWith("UNIQUE constraint"), 2627,
+                        If(msg.StartsWith("Conversion failed"), 245, If(msg.StartsWith("Error converting"), 8114, 50000))))))
                 Catch ex As Exception
                     res.ErrorNumber = 50000 : res.ErrorMessage = ex.Message
                 End Try
@@ -170,24 +172,22 @@ Class Catalog
         Return results
     End Function
 
-    ''' <summary>For a table whose first column is an identity (INTEGER PRIMARY KEY): its other columns; else Nothing.</summary>
-    Private Function NonIdentityColumns(table As String) As String()
-        Dim cols As New List(Of String), identity = False, pks = 0
+    ''' <summary>The table's columns with their declared types; the identity is a first column that is the only key and INTEGER.</summary>
+    Private Function TableColumns(table As String) As TSql.Column()
+        Dim cols As New List(Of TSql.Column), pks = 0
         Using cmd = conn.CreateCommand()
             cmd.CommandText = "PRAGMA table_info(""" & table.Replace("""", "") & """)"
             Using rd = cmd.ExecuteReader()
                 While rd.Read()
-                    Dim isPk = Convert.ToInt32(rd("pk")) > 0
+                    Dim isPk = Convert.ToInt32(rd("pk")) > 0, type = CStr(rd("type"))
                     If isPk Then pks += 1
-                    If isPk AndAlso cols.Count = 0 AndAlso Not identity AndAlso String.Equals(CStr(rd("type")), "INTEGER", StringComparison.OrdinalIgnoreCase) Then
-                        identity = True
-                    Else
-                        cols.Add(CStr(rd("name")))
-                    End If
+                    cols.Add(New TSql.Column With {.Name = CStr(rd("name")), .Type = type,
+                        .Identity = isPk AndAlso cols.Count = 0 AndAlso String.Equals(type, "INTEGER", StringComparison.OrdinalIgnoreCase)})
                 End While
             End Using
         End Using
-        Return If(identity AndAlso pks = 1, cols.ToArray(), Nothing)
+        If pks > 1 Then cols(0).Identity = False
+        Return cols.ToArray()
     End Function
 End Class
 

@@ -147,9 +147,15 @@ Module TSql
         Return name.Trim("["c, "]"c, """"c)
     End Function
 
-    ''' <summary>One statement in T-SQL → SQLite. columnsWithoutIdentity(table) gives the columns that an
-    ''' INSERT ... VALUES leaving out the identity column fills (Nothing when the table has none).</summary>
-    Function Translate(toks As List(Of Tok), columnsWithoutIdentity As Func(Of String, String())) As Stmt
+    ''' <summary>A table's column: its name, declared type and whether it is the identity column.</summary>
+    Class Column
+        Public Name As String
+        Public Type As String
+        Public Identity As Boolean
+    End Class
+
+    ''' <summary>One statement in T-SQL → SQLite. tableColumns(table) gives the table's columns (none when there is no such table).</summary>
+    Function Translate(toks As List(Of Tok), tableColumns As Func(Of String, Column())) As Stmt
         DropTableHints(toks)
         toks = OuterApply(toks)
         AliasEquals(toks)
@@ -161,7 +167,8 @@ Module TSql
         Next
         Identity(toks)
         TextCollation(toks)
-        InsertColumns(toks, columnsWithoutIdentity)
+        InsertColumns(toks, tableColumns)
+        UpdateValues(toks, tableColumns)
         Top(toks)
         Dim st As New Stmt With {.Sql = Concat(toks, 0, toks.Count - 1)}
         st.Params = toks.Where(Function(x) x.Kind = "p"c AndAlso Not x.Text.StartsWith("@@")).Select(Function(x) x.Text).Distinct().ToList()
@@ -293,26 +300,95 @@ Module TSql
         Next
     End Sub
 
-    ''' <summary>INSERT INTO T VALUES(...) with one value less than T has columns, T having an identity column:
-    ''' the column list without the identity column is added.</summary>
-    Private Sub InsertColumns(t As List(Of Tok), columnsWithoutIdentity As Func(Of String, String()))
+    ''' <summary>INSERT INTO T [(columns)] VALUES (...)[, (...)]: without a column list, with one value less than T has
+    ''' columns, T having an identity column, the column list without it is added. Values going into number columns convert.</summary>
+    Private Sub InsertColumns(t As List(Of Tok), tableColumns As Func(Of String, Column()))
         Dim p = Nx(t, -1)
         If Not t(p).Is("INSERT") Then Return
         p = Nx(t, p)
         If t(p).Is("INTO") Then p = Nx(t, p)
         While t(Nx(t, p)).IsOp(".") : p = Nx(t, Nx(t, p)) : End While
-        Dim v = Nx(t, p), o = Nx(t, v)
-        If t(p).Kind <> "i"c OrElse Not t(v).Is("VALUES") OrElse Not t(o).IsOp("(") Then Return
-        Dim c = Closing(t, o), count = If(Nx(t, o) = c, 0, 1), depth = 0
-        For x = o + 1 To c - 1
+        If t(p).Kind <> "i"c Then Return
+        Dim cols = tableColumns(Unquote(t(p).Text)), targets As Column() = Nothing, v = Nx(t, p)
+        If t(v).IsOp("(") Then
+            Dim c = Closing(t, v)
+            targets = Items(t, v + 1, c - 1).Select(Function(it) ColumnNamed(cols, t(it.Item2).Text)).ToArray()
+            v = Nx(t, c)
+        End If
+        If Not t(v).Is("VALUES") Then Return
+        Dim o = Nx(t, v)
+        While t(o).IsOp("(")
+            Dim c = Closing(t, o), values = Items(t, o + 1, c - 1)
+            If targets Is Nothing Then
+                targets = cols.Where(Function(col) Not col.Identity).ToArray()
+                If targets.Length = values.Count AndAlso targets.Length < cols.Length Then
+                    t(p).Post &= " (" & String.Join(",", targets.Select(Function(col) """" & col.Name & """")) & ")"
+                Else
+                    targets = cols
+                End If
+            End If
+            For k = 0 To Math.Min(values.Count, targets.Length) - 1
+                ToNumberColumn(t, values(k), targets(k))
+            Next
+            o = Nx(t, c)
+            If Not t(o).IsOp(",") Then Return
+            o = Nx(t, o)
+        End While
+    End Sub
+
+    ''' <summary>UPDATE T SET column = value, ...: values going into number columns convert.</summary>
+    Private Sub UpdateValues(t As List(Of Tok), tableColumns As Func(Of String, Column()))
+        Dim p = Nx(t, -1)
+        If Not t(p).Is("UPDATE") Then Return
+        p = Nx(t, p)
+        While t(Nx(t, p)).IsOp(".") : p = Nx(t, Nx(t, p)) : End While
+        Dim s = Nx(t, p), e = s, depth = 0
+        If t(p).Kind <> "i"c OrElse Not t(s).Is("SET") Then Return
+        While t(e + 1).Kind <> "e"c AndAlso Not (depth = 0 AndAlso (t(e + 1).Is("WHERE") OrElse t(e + 1).Is("FROM")))
+            e += 1
+            If t(e).IsOp("(") Then depth += 1
+            If t(e).IsOp(")") Then depth -= 1
+        End While
+        Dim cols = tableColumns(Unquote(t(p).Text))
+        For Each it In Items(t, s + 1, e)
+            Dim eq = Nx(t, it.Item1)
+            While t(eq).IsOp(".") : eq = Nx(t, Nx(t, eq)) : End While
+            If Not t(eq).IsOp("=") OrElse eq >= it.Item2 Then Continue For
+            ToNumberColumn(t, (Nx(t, eq), it.Item2), ColumnNamed(cols, t(Pv(t, eq)).Text))
+        Next
+    End Sub
+
+    Private Function ColumnNamed(cols As Column(), name As String) As Column
+        Return cols.FirstOrDefault(Function(col) String.Equals(col.Name, Unquote(name), StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>The comma-separated items (outside parentheses) of tokens a..b, each as its first and last non-blank token.</summary>
+    Private Function Items(t As List(Of Tok), a As Integer, b As Integer) As List(Of (Integer, Integer))
+        Dim result As New List(Of (Integer, Integer)), first = -1, last = -1, depth = 0
+        For x = a To b + 1
+            If x > b OrElse (depth = 0 AndAlso t(x).IsOp(",")) Then
+                If first >= 0 Then result.Add((first, last))
+                first = -1
+                Continue For
+            End If
             If t(x).IsOp("(") Then depth += 1
             If t(x).IsOp(")") Then depth -= 1
-            If depth = 0 AndAlso t(x).IsOp(",") Then count += 1
+            If t(x).Kind <> "w"c Then
+                If first < 0 Then first = x
+                last = x
+            End If
         Next
-        Dim cols = columnsWithoutIdentity(Unquote(t(p).Text))
-        If cols IsNot Nothing AndAlso cols.Length = count Then
-            t(p).Post &= " (" & String.Join(",", cols.Select(Function(col) """" & col & """")) & ")"
-        End If
+        Return result
+    End Function
+
+    ''' <summary>A value (tokens it) going into an int or float column is wrapped in TO_NUMBER. A string literal is varchar
+    ''' to SQL Server; any other value here comes from a parameter, which SqlClient sends as nvarchar.</summary>
+    Private Sub ToNumberColumn(t As List(Of Tok), it As (Integer, Integer), col As Column)
+        Dim type = If(col Is Nothing, "", col.Type.ToLowerInvariant())
+        If Not {"int", "bigint", "smallint", "tinyint", "float", "real"}.Contains(type) Then Return
+        Dim source = If(it.Item1 = it.Item2 AndAlso t(it.Item1).Kind = "s"c, "varchar", "nvarchar")
+        t(it.Item1).Pre &= "TO_NUMBER("
+        t(it.Item2).Post = ", '" & type & "', '" & source & "')" & t(it.Item2).Post
     End Sub
 
     ''' <summary>SELECT [DISTINCT] TOP n ... → SELECT ... LIMIT n, the LIMIT at the end of that SELECT
@@ -356,5 +432,21 @@ Module TSql
         If Double.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, d) Then Return d.ToString(f, Tr)
         If DateTime.TryParse(s, CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then Return dt.ToString(f, Tr)
         Return DBNull.Value
+    End Function
+
+    ''' <summary>TO_NUMBER(value, type, source): a value written into a number column, converted as SQL Server converts it.
+    ''' Empty text becomes 0 and text that is a number becomes that number; other text is refused with SQL Server's error
+    ''' (245 for the integer types, 8114 for float and real). A value that is not text stays as it is.</summary>
+    Function ToNumber(value As Object, type As String, source As String) As Object
+        Dim s = TryCast(value, String), d As Double, l As Long
+        If s Is Nothing Then Return value
+        If type = "float" OrElse type = "real" Then
+            If s.Trim() = "" Then Return 0.0
+            If Double.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, d) AndAlso Double.IsFinite(d) Then Return d
+            Throw New TSqlException(8114, "Error converting data type " & source & " to " & type & ".")
+        End If
+        If s.Trim() = "" Then Return 0L
+        If Long.TryParse(s, NumberStyles.Integer, CultureInfo.InvariantCulture, l) Then Return l
+        Throw New TSqlException(245, "Conversion failed when converting the " & source & " value '" & s & "' to data type " & type & ".")
     End Function
 End Module

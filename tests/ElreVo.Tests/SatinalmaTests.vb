@@ -108,9 +108,9 @@ Public Class SatinalmaTests
         Assert.Equal("ok", s.Cagir("Satinalma.aspx", "StokKodAckAramaTamam", "GD002"))
         Dim kayit = Assert.Single(Liste(s, "Satinalma.aspx"))
         Assert.Equal({"GD002", "2", "1", "5", "189,75", "150,00"}, {kayit("KOD"), kayit("TIP"), kayit("DRM"), kayit("SIPMIKTAR"), kayit("SATISFIYATI"), kayit("ALISFIYATI")})
+        Threading.Thread.Sleep(1100)
         Assert.Equal("ok", s.Cagir("Satinalma.aspx", "YeniUrunSaveData", "YN001", "YENİ ÜRÜN", "3", "deneme"))
-        Liste(s, "Satinalma.aspx")
-        Dim yeni = Satir(s, "Satinalma.aspx", "YN001")
-        Assert.Equal({"YENİ ÜRÜN", "ADET", "3", "1", "2"}, {yeni("CINSI"), yeni("BIRIM"), yeni("ALMIKTAR"), yeni("DRM"), yeni("TIP")})
+        Dim yeni = Assert.Single(Liste(s, "Satinalma.aspx"))
+        Assert.Equal({"YN001", "YENİ ÜRÜN", "ADET", "3", "1", "2"}, {yeni("KOD"), yeni("CINSI"), yeni("BIRIM"), yeni("ALMIKTAR"), yeni("DRM"), yeni("TIP")})
     End Sub
 End Class

@@ -78,6 +78,10 @@ Public Class SiparisTests
         Assert.Equal("ok", s.Cagir("Siparis.aspx", "SaveData", "4", "kapıya ""acil""", id))
         Dim kayit = Satir(s, "Siparis.aspx", "GD001")
         Assert.Equal({"4", "0", "4", "kapıya 'acil'"}, {kayit("MIKTAR1"), kayit("MIKTAR2"), kayit("SIPMIKTAR"), kayit("ACK")})
+        Assert.StartsWith("Error converting data type nvarchar to float.", s.Cagir("Siparis.aspx", "SaveData", "abc", "", id))
+        Assert.Equal("4", Satir(s, "Siparis.aspx", "GD001")("MIKTAR1"))
+        Assert.Equal("ok", s.Cagir("Siparis.aspx", "SaveData", "", "", id))
+        Assert.Equal("0", Satir(s, "Siparis.aspx", "GD001")("MIKTAR1"))
         Assert.Contains("siparissilbuton", s.Getir("Siparis.aspx"))
         Assert.DoesNotContain("siparissilbuton", Kasa2("1").Getir("Siparis.aspx"))
     End Sub
