@@ -300,40 +300,26 @@ Module TSql
         Next
     End Sub
 
-    ''' <summary>INSERT INTO T [(columns)] VALUES (...)[, (...)]: without a column list, with one value less than T has
-    ''' columns, T having an identity column, the column list without it is added. Values going into number columns convert.</summary>
+    ''' <summary>INSERT INTO T VALUES(...): with one value less than T has columns, T having an identity column, the column
+    ''' list without the identity column is added. Values going into number columns convert.</summary>
     Private Sub InsertColumns(t As List(Of Tok), tableColumns As Func(Of String, Column()))
         Dim p = Nx(t, -1)
         If Not t(p).Is("INSERT") Then Return
         p = Nx(t, p)
         If t(p).Is("INTO") Then p = Nx(t, p)
         While t(Nx(t, p)).IsOp(".") : p = Nx(t, Nx(t, p)) : End While
-        If t(p).Kind <> "i"c Then Return
-        Dim cols = tableColumns(Unquote(t(p).Text)), targets As Column() = Nothing, v = Nx(t, p)
-        If t(v).IsOp("(") Then
-            Dim c = Closing(t, v)
-            targets = Items(t, v + 1, c - 1).Select(Function(it) ColumnNamed(cols, t(it.Item2).Text)).ToArray()
-            v = Nx(t, c)
+        Dim v = Nx(t, p), o = Nx(t, v)
+        If t(p).Kind <> "i"c OrElse Not t(v).Is("VALUES") OrElse Not t(o).IsOp("(") Then Return
+        Dim values = Items(t, o + 1, Closing(t, o) - 1), cols = tableColumns(Unquote(t(p).Text))
+        Dim targets = cols.Where(Function(col) Not col.Identity).ToArray()
+        If targets.Length = values.Count AndAlso targets.Length < cols.Length Then
+            t(p).Post &= " (" & String.Join(",", targets.Select(Function(col) """" & col.Name & """")) & ")"
+        Else
+            targets = cols
         End If
-        If Not t(v).Is("VALUES") Then Return
-        Dim o = Nx(t, v)
-        While t(o).IsOp("(")
-            Dim c = Closing(t, o), values = Items(t, o + 1, c - 1)
-            If targets Is Nothing Then
-                targets = cols.Where(Function(col) Not col.Identity).ToArray()
-                If targets.Length = values.Count AndAlso targets.Length < cols.Length Then
-                    t(p).Post &= " (" & String.Join(",", targets.Select(Function(col) """" & col.Name & """")) & ")"
-                Else
-                    targets = cols
-                End If
-            End If
-            For k = 0 To Math.Min(values.Count, targets.Length) - 1
-                ToNumberColumn(t, values(k), targets(k))
-            Next
-            o = Nx(t, c)
-            If Not t(o).IsOp(",") Then Return
-            o = Nx(t, o)
-        End While
+        For k = 0 To Math.Min(values.Count, targets.Length) - 1
+            ToNumberColumn(t, values(k), targets(k))
+        Next
     End Sub
 
     ''' <summary>UPDATE T SET column = value, ...: values going into number columns convert.</summary>
@@ -352,15 +338,11 @@ Module TSql
         Dim cols = tableColumns(Unquote(t(p).Text))
         For Each it In Items(t, s + 1, e)
             Dim eq = Nx(t, it.Item1)
-            While t(eq).IsOp(".") : eq = Nx(t, Nx(t, eq)) : End While
             If Not t(eq).IsOp("=") OrElse eq >= it.Item2 Then Continue For
-            ToNumberColumn(t, (Nx(t, eq), it.Item2), ColumnNamed(cols, t(Pv(t, eq)).Text))
+            Dim name = Unquote(t(it.Item1).Text)
+            ToNumberColumn(t, (Nx(t, eq), it.Item2), cols.FirstOrDefault(Function(col) String.Equals(col.Name, name, StringComparison.OrdinalIgnoreCase)))
         Next
     End Sub
-
-    Private Function ColumnNamed(cols As Column(), name As String) As Column
-        Return cols.FirstOrDefault(Function(col) String.Equals(col.Name, Unquote(name), StringComparison.OrdinalIgnoreCase))
-    End Function
 
     ''' <summary>The comma-separated items (outside parentheses) of tokens a..b, each as its first and last non-blank token.</summary>
     Private Function Items(t As List(Of Tok), a As Integer, b As Integer) As List(Of (Integer, Integer))
