@@ -66,6 +66,7 @@ Class Catalog
         conn.Open()
         conn.CreateFunction(Of Object, Object, Object)("FORMAT", AddressOf TSql.Format, True)
         conn.CreateFunction(Of Object, String, String, Object)("TO_NUMBER", AddressOf TSql.ToNumber, True)
+        conn.CreateFunction(Of Object, Long, Object)("TO_TEXT", AddressOf TSql.ToText, True)
         conn.CreateCollation("Turkish_CI_AS", Function(a, b) String.Compare(a, b, Tr, CompareOptions.IgnoreCase))
         Using cmd = conn.CreateCommand()
             cmd.CommandText = "PRAGMA busy_timeout=5000"
@@ -122,6 +123,26 @@ Class Catalog
         Console.Error.WriteLine("created " & file & " from " & script)
     End Sub
 
+    ''' <summary>A transaction holds the catalog for its session (its own thread) until COMMIT or ROLLBACK.</summary>
+    Public Sub BeginTran()
+        Monitor.Enter(conn)
+        Using cmd = conn.CreateCommand()
+            cmd.CommandText = "BEGIN"
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Public Sub EndTran(verb As String)
+        Try
+            Using cmd = conn.CreateCommand()
+                cmd.CommandText = verb
+                cmd.ExecuteNonQuery()
+            End Using
+        Finally
+            Monitor.Exit(conn)
+        End Try
+    End Sub
+
     ''' <summary>Runs a T-SQL batch statement by statement; stops at the first error.</summary>
     Public Function Execute(sql As String, params As Dictionary(Of String, Object)) As List(Of StmtResult)
         Dim results As New List(Of StmtResult)
@@ -162,7 +183,7 @@ Class Catalog
                     res.ErrorMessage = msg
                     res.ErrorNumber = If(msg.StartsWith("no such table"), 208, If(msg.StartsWith("no such column"), 207,
                         If(msg.Contains("syntax error"), 102, If(msg.StartsWith("UNIQUE constraint"), 2627,
-                        If(msg.StartsWith("Conversion failed"), 245, If(msg.StartsWith("Error converting"), 8114, 50000))))))
+                        If(msg.StartsWith("Conversion failed"), 245, If(msg.StartsWith("Error converting"), 8114, If(msg.StartsWith("String or binary"), 8152, 50000)))))))
                 Catch ex As Exception
                     res.ErrorNumber = 50000 : res.ErrorMessage = ex.Message
                 End Try

@@ -364,9 +364,15 @@ Module TSql
     End Function
 
     ''' <summary>A value (tokens it) going into an int or float column is wrapped in TO_NUMBER. A string literal is varchar
-    ''' to SQL Server; any other value here comes from a parameter, which SqlClient sends as nvarchar.</summary>
+    ''' to SQL Server; any other value here comes from a parameter, which SqlClient sends as nvarchar. One going into a
+    ''' (n)(var)char(n) column is wrapped in TO_TEXT, which refuses text longer than n.</summary>
     Private Sub ToNumberColumn(t As List(Of Tok), it As (Integer, Integer), col As Column)
         Dim type = If(col Is Nothing, "", col.Type.ToLowerInvariant())
+        Dim size = Text.RegularExpressions.Regex.Match(type, "^n?(var)?char\((\d+)\)$")
+        If size.Success Then
+            t(it.Item1).Pre &= "TO_TEXT("
+            t(it.Item2).Post = ", " & size.Groups(2).Value & ")" & t(it.Item2).Post
+        End If
         If Not {"int", "bigint", "smallint", "tinyint", "float", "real"}.Contains(type) Then Return
         Dim source = If(it.Item1 = it.Item2 AndAlso t(it.Item1).Kind = "s"c, "varchar", "nvarchar")
         t(it.Item1).Pre &= "TO_NUMBER("
@@ -414,6 +420,13 @@ Module TSql
         If Double.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, d) Then Return d.ToString(f, Tr)
         If DateTime.TryParse(s, CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then Return dt.ToString(f, Tr)
         Return DBNull.Value
+    End Function
+
+    ''' <summary>TO_TEXT(value, size): text longer than the column's size is refused with SQL Server's error 8152.</summary>
+    Function ToText(value As Object, size As Long) As Object
+        Dim s = TryCast(value, String)
+        If s IsNot Nothing AndAlso s.Length > size Then Throw New TSqlException(8152, "String or binary data would be truncated.")
+        Return value
     End Function
 
     ''' <summary>TO_NUMBER(value, type, source): a value written into a number column, converted as SQL Server converts it.

@@ -50,6 +50,11 @@ Class TdsWriter
         m.B(type) : m.BVar(newValue) : m.BVar(oldValue)
         Token(&HE3, m)
     End Sub
+    Sub EnvChangeBytes(type As Integer, newValue As Byte(), oldValue As Byte()) ' B_VARBYTE values
+        Dim m As New TdsWriter
+        m.B(type) : m.B(newValue.Length) : m.Raw(newValue) : m.B(oldValue.Length) : m.Raw(oldValue)
+        Token(&HE3, m)
+    End Sub
 End Class
 
 ''' <summary>Reads the fields of a request message.</summary>
@@ -144,6 +149,7 @@ Class TdsSession
     Private packetSize As Integer = 4096
     Private packetId As Integer = 1
     Private cat As Catalog
+    Private inTran As Boolean
 
     Sub New(client As TcpClient, spid As Integer)
         Me.client = client
@@ -158,7 +164,8 @@ Class TdsSession
                 Dim payload = ReadMessage(type, status)
                 If payload Is Nothing Then Exit Do
                 If (status And &H2) <> 0 Then Continue Do ' the client asked to ignore this message
-                ' status bit 0x08/0x10 (reset connection, sent by the pool on reuse): no session state kept here
+                ' status bit 0x08/0x10 (reset connection, sent by the pool on reuse): only an open transaction is session state here
+                If (status And &H18) <> 0 AndAlso inTran Then inTran = False : cat.EndTran("ROLLBACK")
                 Select Case type
                     Case &H12 : PreLogin()
                     Case &H10 : If Not Login(payload) Then Exit Do
@@ -169,6 +176,9 @@ Class TdsSession
                     Case &H1, &H3
                         If cat Is Nothing Then Exit Do
                         If type = &H1 Then SqlBatch(payload) Else Rpc(payload)
+                    Case &HE
+                        If cat Is Nothing Then Exit Do
+                        TransactionManager(payload)
                     Case Else
                         Dim w As New TdsWriter
                         w.Message(50000, 16, "TDS message type 0x" & type.ToString("X2") & " is not supported by this server.")
@@ -180,6 +190,7 @@ Class TdsSession
         Catch ex As Exception
             Console.Error.WriteLine("connection " & spid & ": " & ex.ToString())
         Finally
+            If inTran Then cat.EndTran("ROLLBACK")
             client.Close()
         End Try
     End Sub
@@ -292,6 +303,28 @@ Class TdsSession
         Dim r As New TdsReader(p)
         r.SkipHeaders()
         Respond(cat.Execute(Encoding.Unicode.GetString(p, r.Pos, p.Length - r.Pos), Nothing), False)
+    End Sub
+
+    ''' <summary>BEGIN, COMMIT and ROLLBACK of SqlConnection.BeginTransaction; the catalog is this session's until the end.</summary>
+    Private Sub TransactionManager(p As Byte())
+        Dim r As New TdsReader(p)
+        r.SkipHeaders()
+        Dim request = r.U16(), descriptor = BitConverter.GetBytes(CLng(spid))
+        Dim w As New TdsWriter
+        If request = 5 AndAlso Not inTran Then
+            cat.BeginTran() : inTran = True
+            w.EnvChangeBytes(8, descriptor, {})
+        ElseIf (request = 7 OrElse request = 8) AndAlso inTran Then
+            inTran = False : cat.EndTran(If(request = 7, "COMMIT", "ROLLBACK"))
+            w.EnvChangeBytes(If(request = 7, 9, 10), {}, descriptor)
+        Else
+            w.Message(50000, 16, "Transaction request " & request & " is not supported by this server.")
+            w.Done(&HFD, 2, 0, 0)
+            Send(w)
+            Return
+        End If
+        w.Done(&HFD, 0, 0, 0)
+        Send(w)
     End Sub
 
     Private Sub Rpc(p As Byte())
