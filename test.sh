@@ -19,7 +19,7 @@ site=run/test/site
 rm -rf run/test
 mkdir -p "$site"
 cp -r src/. "$site/"
-rm -rf "$site/obj" "$site/BarkodKodAckAramaData.txt"
+rm -rf "$site/obj" "$site/App_Data/BarkodKodAckAramaData.txt"
 awk '/^\[/ { genel = ($0 == "[Genel]") } genel' src/setting.ini | sed 's/^Server=.*/Server=127.0.0.1,14339/' > "$site/setting.ini"
 export SITE=$site RUN=run/test HTTP_PORT=8189 SQL_PORT=14339 FCGI_PORT=9189
 trap './start.sh stop' EXIT

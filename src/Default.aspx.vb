@@ -17,7 +17,7 @@ Public Class _Default
         End If
         '********  Mobil ve Android Kontrol Başi *********
 
-        Dim agent As String = Request.UserAgent.ToString().ToLower()
+        Dim agent As String = If(Request.UserAgent, "").ToString().ToLower()
         If Request.Browser.IsMobileDevice Then
             If agent.Contains("android") Then
                 indirlink.Visible = True
@@ -78,9 +78,9 @@ Public Class _Default
                 evimcerez("magaza") = ""
                 evimcerez.Expires = DateTime.Now.AddYears(1)
                 Response.Cookies.Add(evimcerez)
-                Response.Redirect("Giris.aspx")
                 sqlreader_kullanicikontrol.Close()
                 sqlconn_kullanicikontrol.Close()
+                Response.Redirect("Giris.aspx")
                 Exit Sub
             End If
         End While
@@ -134,7 +134,7 @@ Public Class _Default
                 result.Append(header)
 
                 For i As Integer = 0 To columns
-                    result.AppendFormat("{0}""{1}"":""{2}""", delim, colNames(i).ToString(), Replace(objList(i).ToString, My.Resources.tirnak, "'"))
+                    result.AppendFormat("{0}""{1}"":""{2}""", delim, colNames(i).ToString(), jsonmetin(Replace(objList(i).ToString, My.Resources.tirnak, "'")))
                     delim = ","
                 Next
 
@@ -145,7 +145,7 @@ Public Class _Default
             Return result.ToString
 
         Catch
-            Return ""
+            Throw
         End Try
        
     End Function
@@ -201,7 +201,10 @@ Public Class _Default
                 sqlreader_giris = sqlcmd_giris.ExecuteReader
                 sonuc = ConvertDataReaderToJSON(sqlreader_giris)
                 sqlconn_giris.Close()
-                System.IO.File.WriteAllText(HttpContext.Current.Server.MapPath("~") & "\BarkodKodAckAramaData.txt", sonuc)
+                Try
+                    System.IO.File.WriteAllText(HttpContext.Current.Server.MapPath("~/App_Data") & "\BarkodKodAckAramaData.txt", sonuc)
+                Catch
+                End Try
                 If (sonuc <> "") Then
                     Return "<cok>" + sonuc
                 End If

@@ -31,11 +31,14 @@ Public Class Giris
         connc.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
         connc.Open()
         cmdc.Connection = connc
-        cmdc.CommandText = "Select * From KULLANICI WITH(NOLOCK) WHERE KUL=@KUL AND PASS=@PASS"
+        cmdc.CommandText = "Select * From KULLANICI WITH(NOLOCK) WHERE KUL=@KUL"
         cmdc.Parameters.AddWithValue("@KUL", kullanicitex.Text & "")
-        cmdc.Parameters.AddWithValue("@PASS", sifretex.Text & "")
         readerc = cmdc.ExecuteReader()
-        If readerc.Read() = False Then
+        Dim bulundu As Boolean = False
+        While Not bulundu AndAlso readerc.Read()
+            bulundu = sifredogru(sifretex.Text & "", readerc("PASS").ToString())
+        End While
+        If Not bulundu Then
             mesajlabel.Text = "Kullanıcı adı veya şifre hatalı."
         ElseIf InStr(readerc("MGZ").ToString(), "-" & magazalist.SelectedValue & "-") <= 0 Then
             mesajlabel.Text = "Bu mağazaya giriş yetkiniz yok."
@@ -46,6 +49,7 @@ Public Class Giris
             evimcerez("user") = readerc("KUL").ToString()
             evimcerez("mgz") = magazalist.SelectedValue
             evimcerez("mgzack") = magazalist.SelectedItem.Text
+            evimcerez("imza") = cerezimza(evimcerez)
             evimcerez.Expires = DateTime.Now.AddYears(1)
             Response.Cookies.Add(evimcerez)
             readerc.Close()

@@ -12,7 +12,7 @@ Public Class Satinalma
     Public menustr As String = ""
     Public girisbilgi As String = ""
     Public magzaon(5) As String
-    Public Shared ordervalue(4) As String
+    Public ordervalue(4) As String
     Public colonvisiblestr As String = "1111111111111111111111111111111111111111111111111111111111111"
     Public Shared ozkodacklist1 As New List(Of String)
     Public Shared ozkodacklist2 As New List(Of String)
@@ -74,6 +74,8 @@ Public Class Satinalma
                 evimcerez("magaza") = ""
                 evimcerez.Expires = DateTime.Now.AddYears(1)
                 Response.Cookies.Add(evimcerez)
+                sqldr.Close()
+                sqlconn.Close()
                 Response.Redirect("Giris.aspx")
             End If
             menustr = menustr & _
@@ -101,9 +103,9 @@ Public Class Satinalma
                 evimcerez("magaza") = ""
                 evimcerez.Expires = DateTime.Now.AddYears(1)
                 Response.Cookies.Add(evimcerez)
-                Response.Redirect("Giris.aspx")
                 sqldr.Close()
                 sqlconn.Close()
+                Response.Redirect("Giris.aspx")
                 Exit Sub
             End If
             Exit Do
@@ -125,6 +127,7 @@ Public Class Satinalma
         ozkodlist3.Items.Add("00- Tümü")
         ozkodlist4.Items.Add("00- Tümü")
         ozkodlist5.Items.Add("00- Tümü")
+        SyncLock ozkodacklist1
         ozkodacklist1.Clear()
         ozkodacklist2.Clear()
         ozkodacklist3.Clear()
@@ -179,7 +182,9 @@ Public Class Satinalma
             sqldr.Close()
             sqlconn.Close()
         Catch
+            sqlconn.Close()
         End Try
+        End SyncLock
         ozkodlist1.Text = HttpContext.Current.Session("ozkod1str")
         ozkodlist2.Text = HttpContext.Current.Session("ozkod2str")
         ozkodlist3.Text = HttpContext.Current.Session("ozkod3str")
@@ -257,7 +262,7 @@ Public Class Satinalma
                 rdr.GetValues(values)
                 jsonResult.Append(separator)
                 For x As Integer = 0 To numberOfColumns
-                    jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), Replace(values(x).ToString(), My.Resources.tirnak, "'"))
+                    jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(Replace(values(x).ToString(), My.Resources.tirnak, "'")))
                     innerSeparator = ","
                 Next
                 jsonResult.Append("}")
@@ -265,7 +270,7 @@ Public Class Satinalma
             Loop
             Return jsonResult.ToString()
         Catch
-            Return ""
+            Throw
         End Try
     End Function
 
@@ -285,17 +290,17 @@ Public Class Satinalma
                 jsonResult.Append(separator)
                 For x As Integer = 0 To numberOfColumns
                     If columns(x) = "OZKOD1" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), ozkodackbul("1", values(x).ToString()))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("1", values(x).ToString())))
                     ElseIf columns(x) = "OZKOD2" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), ozkodackbul("2", values(x).ToString()))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("2", values(x).ToString())))
                     ElseIf columns(x) = "OZKOD3" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), ozkodackbul("3", values(x).ToString()))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("3", values(x).ToString())))
                     ElseIf columns(x) = "OZKOD4" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), ozkodackbul("4", values(x).ToString()))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("4", values(x).ToString())))
                     ElseIf columns(x) = "OZKOD5" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), ozkodackbul("5", values(x).ToString()))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("5", values(x).ToString())))
                     Else
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), Replace(values(x).ToString(), My.Resources.tirnak, "'"))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(Replace(values(x).ToString(), My.Resources.tirnak, "'")))
                     End If
                     innerSeparator = ","
                 Next
@@ -304,7 +309,7 @@ Public Class Satinalma
             Loop
             Return jsonResult.ToString()
         Catch
-            Return ""
+            Throw
         End Try
     End Function
 
@@ -479,6 +484,7 @@ Public Class Satinalma
             sqldr.Close()
             sqlconn.Close()
         Catch
+            sqlconn.Close()
             Return "<err>" & Err.Description
         End Try
         HttpContext.Current.Session("urungirisurunkod") = ""
@@ -489,6 +495,7 @@ Public Class Satinalma
     Public Shared Function SiralamaSql(order1 As String, order2 As String, order3 As String, order4 As String, orderascdesc As String) As String
         Dim ordertext As String = ""
         Dim siralamaliste As New List(Of String)
+        Dim ordervalue(4) As String
         ordervalue(0) = orderascdesc
         ordervalue(1) = order1
         ordervalue(2) = order2
@@ -551,6 +558,7 @@ Public Class Satinalma
     End Function
 
     Public Shared Function ozkodackbul(ozkodno As String, ozkodkod As String) As String
+        SyncLock ozkodacklist1
         If ozkodno = "1" Then
             Try
                 For i As Integer = 0 To ozkodacklist1.Count - 1
@@ -606,13 +614,14 @@ Public Class Satinalma
                 Return ""
             End Try
         End If
+        End SyncLock
         Return ""
     End Function
 
     <WebMethod()>
     Public Shared Function SaveData(miktar As String, id As String) As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -625,14 +634,15 @@ Public Class Satinalma
             sqlconn.Close()
             Return "ok"
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
 
     <WebMethod()>
     Public Shared Function TekAlimTamam(id As String) As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -644,14 +654,15 @@ Public Class Satinalma
             sqlconn.Close()
             Return "ok"
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
 
     <WebMethod()>
     Public Shared Function TekAlimTamamdegil(id As String) As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -663,14 +674,15 @@ Public Class Satinalma
             sqlconn.Close()
             Return "ok"
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
 
     <WebMethod()>
     Public Shared Function TekAlimbitti(id As String) As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -682,14 +694,15 @@ Public Class Satinalma
             sqlconn.Close()
             Return "ok"
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
 
     <WebMethod()>
     Public Shared Function TumAlimTamam() As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -700,14 +713,15 @@ Public Class Satinalma
             sqlconn.Close()
             Return "ok"
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
 
     <WebMethod()>
     Public Shared Function TumAlimTamamdegil() As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -718,14 +732,15 @@ Public Class Satinalma
             sqlconn.Close()
             Return "ok"
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
 
     <WebMethod()>
     Public Shared Function TumAlimBitti() As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -736,14 +751,15 @@ Public Class Satinalma
             sqlconn.Close()
             Return "ok"
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
 
     <WebMethod()>
     Public Shared Function Alimyapilanbitti() As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -754,14 +770,15 @@ Public Class Satinalma
             sqlconn.Close()
             Return "ok"
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
 
     <WebMethod()>
     Public Shared Function Alimyapilantumusil() As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -772,6 +789,7 @@ Public Class Satinalma
             sqlconn.Close()
             Return "ok"
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
@@ -889,8 +907,8 @@ Public Class Satinalma
 
     <WebMethod()>
     Public Shared Function satinalmayukle(stokkodu As String) As String
+        Dim sqlconn As New SqlConnection
         Try
-            Dim sqlconn As New SqlConnection
             Dim sqldr As SqlDataReader                  'sqlreader tanımlıyouz
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
             Dim sqlkayitsayisi As Integer = 0
@@ -942,6 +960,7 @@ Public Class Satinalma
             sqlconn.Close()
             Return donusstr
         Catch
+            sqlconn.Close()
             Return Err.Description
         End Try
     End Function
@@ -1034,7 +1053,7 @@ Public Class Satinalma
                     donusstr1 = ConvertDataReaderToJSON(sqldr)
                 Catch
                     sqlconn.Close()
-                    Return ""
+                    Return "<err>" & Err.Description
                 End Try
                 sqlconn.Close()
                 If Not donusstr1 = "" Then
@@ -1079,6 +1098,7 @@ Public Class Satinalma
 
         For i As Integer = 0 To numbersinput.Count - 1
             'listekod(tek ana kod)'
+            Array.Clear(kodcarray, 0, kodcarray.Length)
             Try
                 sqlcmd.Parameters.Clear()
                 sqlcmd.Parameters.AddWithValue("@KOD", UCase(numbersinput(i)))
@@ -1105,6 +1125,7 @@ Public Class Satinalma
                 Return ""
             End Try
 
+            Try
             m1miktar = 0
             m2miktar = 0
             m3miktar = 0
@@ -1149,10 +1170,10 @@ Public Class Satinalma
                     rstcmd.ExecuteNonQuery()
                 End If
             End If
-            If kayidivar = 0 Then
+            If kayidivar = 0 And kodcarray(1) <> "" Then
                 'kayıt yok, insert yap'
                 rstcmd.CommandText = "INSERT INTO SIPARIS" & " " & _
-                    "VALUES('2','1',@YKOD,@CINSI,@BIRIM,'1','1','1','1','1','0',''," & _
+                    "VALUES('2','1',@YKOD,@CINSI,@BIRIM,@M1,@M2,@M3,@M4,@M5,'0',''," & _
                     "@OZKOD1,@OZKOD2,@OZKOD3,@OZKOD4,@OZKOD5,@SATFIYAT,@ALFIYAT,@CONT)"
                 rstcmd.Parameters.AddWithValue("@YKOD", If(kodcarray(1), ""))
                 rstcmd.Parameters.AddWithValue("@CINSI", If(kodcarray(2), ""))
@@ -1164,8 +1185,16 @@ Public Class Satinalma
                 rstcmd.Parameters.AddWithValue("@OZKOD5", If(kodcarray(8), ""))
                 rstcmd.Parameters.AddWithValue("@SATFIYAT", rakamvn(kodcarray(9)) & "")
                 rstcmd.Parameters.AddWithValue("@ALFIYAT", rakamvn(kodcarray(10)) & "")
+                For m As Integer = 1 To 5
+                    rstcmd.Parameters.AddWithValue("@M" & m, If(HttpContext.Current.Request.Cookies("evimcerez")("mgz") = CStr(m), "1", "0"))
+                Next
                 rstcmd.ExecuteNonQuery()
             End If
+            Catch
+                sqlconn.Close()
+                rstconn.Close()
+                Return "<err>" & Err.Description
+            End Try
         Next
         sqlconn.Close()
         rstconn.Close()
@@ -1212,10 +1241,11 @@ Public Class Satinalma
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
             sqlconn.Open()
             sqlcmd.Connection = sqlconn
-            sqlcmd.CommandText = "INSERT INTO SIPARIS" & " " & "VALUES('2','1',@KOD,@CINSI,'ADET','0','0','0','0','0',@MIKTAR,'','','','','','','0','0','')"
+            sqlcmd.CommandText = "INSERT INTO SIPARIS" & " " & "VALUES('2','1',@KOD,@CINSI,'ADET','0','0','0','0','0',@MIKTAR,@ACK,'','','','','','0','0','')"
             sqlcmd.Parameters.AddWithValue("@KOD", If(kod, ""))
             sqlcmd.Parameters.AddWithValue("@CINSI", If(cinsi, ""))
             sqlcmd.Parameters.AddWithValue("@MIKTAR", If(miktar, ""))
+            sqlcmd.Parameters.AddWithValue("@ACK", sqltirnak(aciklama) & "")
             sqlcmd.ExecuteNonQuery()
             sqlcmd.CommandText = "UPDATE SIPARIS SET CONT=@CONT WHERE ID=(SELECT MAX(ID) FROM SIPARIS WHERE KOD=@KOD)"
             sqlcmd.Parameters.AddWithValue("@CONT", CStr(Now))

@@ -9,7 +9,7 @@ Public Class SatinalmaGenel
     Public menustr As String = ""
     Public girisbilgi As String = ""
     Public magzaon(5) As String
-    Public Shared ordervalue(4) As String
+    Public ordervalue(4) As String
     Public Shared ozkodacklist1 As New List(Of String)
     Public Shared ozkodacklist2 As New List(Of String)
     Public Shared ozkodacklist3 As New List(Of String)
@@ -78,6 +78,8 @@ Public Class SatinalmaGenel
                 myCookie("magaza") = ""
                 myCookie.Expires = DateTime.Now.AddYears(1)
                 Response.Cookies.Add(myCookie)
+                okuyucu.Close()
+                baglan.Close()
                 Response.Redirect("Giris.aspx")
             End If
 
@@ -105,10 +107,10 @@ Public Class SatinalmaGenel
                 myCookie("magaza") = ""
                 myCookie.Expires = DateTime.Now.AddYears(1)
                 Response.Cookies.Add(myCookie)
-                Response.Redirect("Giris.aspx")
-
                 okuyucu.Close()
                 baglan.Close()
+                Response.Redirect("Giris.aspx")
+
                 Exit Sub
             End If
             okuyucu.Close()
@@ -133,6 +135,7 @@ Public Class SatinalmaGenel
         ozkodlist3.Items.Add("00- Tümü")
         ozkodlist4.Items.Add("00- Tümü")
         ozkodlist5.Items.Add("00- Tümü")
+        SyncLock ozkodacklist1
         ozkodacklist1.Clear()
         ozkodacklist2.Clear()
         ozkodacklist3.Clear()
@@ -196,7 +199,9 @@ Public Class SatinalmaGenel
             baglan.Close()
 
         Catch
+            baglan.Close()
         End Try
+        End SyncLock
     End Sub
     Public Sub magazayukle()
         Dim baglan As New SqlConnection
@@ -260,7 +265,7 @@ Public Class SatinalmaGenel
                 rdr.GetValues(values)
                 rows_json.Append(cols_json)
                 For x = 0 To cols
-                    rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, Replace(values(x).ToString, My.Resources.tirnak, "'"))
+                    rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(Replace(values(x).ToString, My.Resources.tirnak, "'")))
                     col_json = ","
                 Next
                 rows_json.Append("}")
@@ -268,7 +273,7 @@ Public Class SatinalmaGenel
             End While
             json = rows_json.ToString
         Catch
-            json = ""
+            Throw
         End Try
         Return json
     End Function
@@ -290,17 +295,17 @@ Public Class SatinalmaGenel
                 rows_json.Append(cols_json)
                 For x = 0 To cols
                     If colnames(x) = "OZKOD1" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, ozkodackbul("1", values(x).ToString))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("1", values(x).ToString)))
                     ElseIf colnames(x) = "OZKOD2" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, ozkodackbul("2", values(x).ToString))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("2", values(x).ToString)))
                     ElseIf colnames(x) = "OZKOD3" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, ozkodackbul("3", values(x).ToString))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("3", values(x).ToString)))
                     ElseIf colnames(x) = "OZKOD4" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, ozkodackbul("4", values(x).ToString))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("4", values(x).ToString)))
                     ElseIf colnames(x) = "OZKOD5" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, ozkodackbul("5", values(x).ToString))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("5", values(x).ToString)))
                     Else
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, Replace(values(x).ToString, My.Resources.tirnak, "'"))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(Replace(values(x).ToString, My.Resources.tirnak, "'")))
 
                     End If
 
@@ -311,7 +316,7 @@ Public Class SatinalmaGenel
             End While
             json = rows_json.ToString
         Catch
-            json = ""
+            Throw
         End Try
         Return json
     End Function
@@ -431,6 +436,7 @@ Public Class SatinalmaGenel
             baglan.Close()
 
         Catch
+            baglan.Close()
             Return "<err>" & Err.Description
         End Try
         System.Web.HttpContext.Current.Session("urungirisurunkodgenel") = ""
@@ -442,6 +448,7 @@ Public Class SatinalmaGenel
     Public Shared Function SiralamaSql(order1 As String, order2 As String, order3 As String, order4 As String, orderascdesc As String) As String
         Dim sirastr As String = ""
         Dim ordnolist As New List(Of String)
+        Dim ordervalue(4) As String
 
         ordervalue(0) = orderascdesc
         ordervalue(1) = order1
@@ -507,6 +514,7 @@ Public Class SatinalmaGenel
         Return "ok"
     End Function
     Public Shared Function ozkodackbul(ozkodno As String, ozkodkod As String) As String
+        SyncLock ozkodacklist1
         If ozkodno = "1" Then
             Try
                 For y As Integer = 0 To ozkodacklist1.Count - 1
@@ -562,14 +570,15 @@ Public Class SatinalmaGenel
                 Return ""
             End Try
         End If
+        End SyncLock
 
         Return ""
     End Function
     <WebMethod()>
     Public Shared Function SaveData(miktar As String, id As String) As String
+        Dim baglan As New SqlConnection
         Try
 
-            Dim baglan As New SqlConnection
             Dim komut As New SqlCommand
             If sqlserveradial = "" Then readsetting()
             baglan.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -581,14 +590,15 @@ Public Class SatinalmaGenel
             komut.ExecuteNonQuery()
             baglan.Close()
         Catch
+            baglan.Close()
             Return Err.Description
         End Try
         Return "ok"
     End Function
     <WebMethod()>
     Public Shared Function TekAlimTamam(id As String) As String
+        Dim baglan As New SqlConnection
         Try
-            Dim baglan As New SqlConnection
             Dim komut As New SqlCommand
             If sqlserveradial = "" Then readsetting()
             baglan.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -599,14 +609,15 @@ Public Class SatinalmaGenel
             komut.ExecuteNonQuery()
             baglan.Close()
         Catch
+            baglan.Close()
             Return Err.Description
         End Try
         Return "ok"
     End Function
     <WebMethod()>
     Public Shared Function TekAlimTamamdegil(id As String) As String
+        Dim baglan As New SqlConnection
         Try
-            Dim baglan As New SqlConnection
             Dim komut As New SqlCommand
             If sqlserveradial = "" Then readsetting()
             baglan.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -617,14 +628,15 @@ Public Class SatinalmaGenel
             komut.ExecuteNonQuery()
             baglan.Close()
         Catch
+            baglan.Close()
             Return Err.Description
         End Try
         Return "ok"
     End Function
     <WebMethod()>
     Public Shared Function TekAlimbitti(id As String) As String
+        Dim baglan As New SqlConnection
         Try
-            Dim baglan As New SqlConnection
             Dim komut As New SqlCommand
             If sqlserveradial = "" Then readsetting()
             baglan.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -635,14 +647,15 @@ Public Class SatinalmaGenel
             komut.ExecuteNonQuery()
             baglan.Close()
         Catch
+            baglan.Close()
             Return Err.Description
         End Try
         Return "ok"
     End Function
     <WebMethod()>
     Public Shared Function TumAlimTamam() As String
+        Dim baglan As New SqlConnection
         Try
-            Dim baglan As New SqlConnection
             Dim komut As New SqlCommand
             If sqlserveradial = "" Then readsetting()
             baglan.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -652,14 +665,15 @@ Public Class SatinalmaGenel
             komut.ExecuteNonQuery()
             baglan.Close()
         Catch
+            baglan.Close()
             Return Err.Description
         End Try
         Return "ok"
     End Function
     <WebMethod()>
     Public Shared Function TumAlimTamamdegil() As String
+        Dim baglan As New SqlConnection
         Try
-            Dim baglan As New SqlConnection
             Dim komut As New SqlCommand
             If sqlserveradial = "" Then readsetting()
             baglan.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -669,14 +683,15 @@ Public Class SatinalmaGenel
             komut.ExecuteNonQuery()
             baglan.Close()
         Catch
+            baglan.Close()
             Return Err.Description
         End Try
         Return "ok"
     End Function
     <WebMethod()>
     Public Shared Function TumAlimBitti() As String
+        Dim baglan As New SqlConnection
         Try
-            Dim baglan As New SqlConnection
             Dim komut As New SqlCommand
             If sqlserveradial = "" Then readsetting()
             baglan.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -686,14 +701,15 @@ Public Class SatinalmaGenel
             komut.ExecuteNonQuery()
             baglan.Close()
         Catch
+            baglan.Close()
             Return Err.Description
         End Try
         Return "ok"
     End Function
     <WebMethod()>
     Public Shared Function Alimyapilanbitti() As String
+        Dim baglan As New SqlConnection
         Try
-            Dim baglan As New SqlConnection
             Dim komut As New SqlCommand
             If sqlserveradial = "" Then readsetting()
             baglan.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -703,6 +719,7 @@ Public Class SatinalmaGenel
             komut.ExecuteNonQuery()
             baglan.Close()
         Catch
+            baglan.Close()
             Return Err.Description
         End Try
         Return "ok"
@@ -827,8 +844,8 @@ Public Class SatinalmaGenel
     <WebMethod()>
     Public Shared Function satinalmayukle(stokkodu As String) As String
         Dim txt As String = ""
+        Dim baglan As New SqlConnection
         Try
-            Dim baglan As New SqlConnection
             Dim okuyucu As SqlDataReader
             Dim komut As New SqlCommand
             Dim kayitadet As Integer = 0
@@ -875,6 +892,7 @@ Public Class SatinalmaGenel
             Return txt
 
         Catch
+            baglan.Close()
             Return Err.Description
         End Try
 
@@ -968,7 +986,7 @@ Public Class SatinalmaGenel
                     txt = ConvertDataReaderToJSON(okuyucu)
                 Catch
                     baglan.Close()
-                    Return ""
+                    Return "<err>" & Err.Description
                 End Try
 
 
@@ -1018,6 +1036,7 @@ Public Class SatinalmaGenel
 
         komut_rst.Connection = baglan_rst
         For i As Integer = 0 To liststok.Count - 1
+            Array.Clear(yenilistesi, 0, yenilistesi.Length)
             Try
                 komut.Parameters.Clear()
                 komut.CommandText = "Select (Select STKFIYTUTAR From STKFIYAT FIY  WITH(NOLOCK) WHERE FIY.STKFIYSTKKOD = STK.STKKOD AND FIY.STKFIYNO = @SATFIYATNO) AS SATFIYAT,(Select STKFIYTUTAR From STKFIYAT FIY  WITH(NOLOCK) WHERE FIY.STKFIYSTKKOD = STK.STKKOD AND FIY.STKFIYNO = @ALISFIYATNO) AS ALFIYAT,* From STKKART STK WITH(NOLOCK) WHERE STK.STKKOD=@STKKOD"
@@ -1045,6 +1064,7 @@ Public Class SatinalmaGenel
                 baglan_rst.Close()
                 Return ""
             End Try
+            Try
             varmi = 0
             komut_rst.Parameters.Clear()
             komut_rst.Parameters.AddWithValue("@KOD", UCase(liststok(i)))
@@ -1070,7 +1090,7 @@ Public Class SatinalmaGenel
                 komut_rst.CommandText = "UPDATE ALIM SET CONT=@CONT WHERE KOD=@KOD"
                 komut_rst.ExecuteNonQuery()
             End If
-            If varmi = 0 Then
+            If varmi = 0 And yenilistesi(1) <> "" Then
                 komut_rst.CommandText = "INSERT INTO ALIM VALUES('2','1',@YKOD,@YCINSI,@YBIRIM,'0','',@YOZKOD1,@YOZKOD2,@YOZKOD3,@YOZKOD4,@YOZKOD5,@YSATFIYAT,@YALFIYAT,@CONT)"
                 komut_rst.Parameters.AddWithValue("@YKOD", yenilistesi(1) & "")
                 komut_rst.Parameters.AddWithValue("@YCINSI", yenilistesi(2) & "")
@@ -1084,6 +1104,11 @@ Public Class SatinalmaGenel
                 komut_rst.Parameters.AddWithValue("@YALFIYAT", rakamvn(yenilistesi(10)) & "")
                 komut_rst.ExecuteNonQuery()
             End If
+            Catch
+                baglan.Close()
+                baglan_rst.Close()
+                Return "<err>" & Err.Description
+            End Try
 
         Next i
         baglan.Close()
@@ -1127,9 +1152,11 @@ Public Class SatinalmaGenel
             komut_rst.Connection = baglan_rst
 
 
-            komut_rst.CommandText = "INSERT INTO ALIM VALUES('2','1',@KOD,@CINSI,'ADET','0','','','','','','','0','0','')"
+            komut_rst.CommandText = "INSERT INTO ALIM VALUES('2','1',@KOD,@CINSI,'ADET',@MIKTAR,@ACK,'','','','','','0','0','')"
             komut_rst.Parameters.AddWithValue("@KOD", kod & "")
             komut_rst.Parameters.AddWithValue("@CINSI", cinsi & "")
+            komut_rst.Parameters.AddWithValue("@MIKTAR", miktar & "")
+            komut_rst.Parameters.AddWithValue("@ACK", sqltirnak(aciklama) & "")
             komut_rst.ExecuteNonQuery()
             komut_rst.CommandText = "UPDATE ALIM SET CONT=@CONT WHERE ID=(SELECT MAX(ID) FROM ALIM WHERE KOD=@KOD)"
             komut_rst.Parameters.AddWithValue("@CONT", CStr(Now))

@@ -8,7 +8,7 @@ Public Class siparis
     Public menustr As String = ""
     Public girisbilgi As String = ""
     Public Shared magzaon(5) As String
-    Public Shared colonvisiblestr As String = "1111111111111111111111111111111111111111111111111111111111111"
+    Public colonvisiblestr As String = "1111111111111111111111111111111111111111111111111111111111111"
     Public Shared ozkodacklist1 As New List(Of String)
     Public Shared ozkodacklist2 As New List(Of String)
     Public Shared ozkodacklist3 As New List(Of String)
@@ -17,7 +17,7 @@ Public Class siparis
     Public Shared girismagazaid As String = ""
     Public Shared colonindexstr(19) As Integer
     Public siparisisilmebutonu As String = ""
-    Public Shared ordervalue(4) As String
+    Public ordervalue(4) As String
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If sqlserveradial = "" Then
@@ -94,6 +94,8 @@ Public Class siparis
                 evimcerez("magaza") = ""
                 evimcerez.Expires = DateTime.Now.AddYears(1)
                 Response.Cookies.Add(evimcerez)
+                readerc.Close()
+                connc.Close()
                 Response.Redirect("Giris.aspx")
             End If
 
@@ -122,10 +124,10 @@ Public Class siparis
                 evimcerez("magaza") = ""
                 evimcerez.Expires = DateTime.Now.AddYears(1)
                 Response.Cookies.Add(evimcerez)
-                Response.Redirect("Giris.aspx")
-
                 readerc.Close()
                 connc.Close()
+                Response.Redirect("Giris.aspx")
+
                 Exit Sub
             End If
             Exit While
@@ -152,6 +154,7 @@ Public Class siparis
         ozkodlist3.Items.Add("00- Tümü")
         ozkodlist4.Items.Add("00- Tümü")
         ozkodlist5.Items.Add("00- Tümü")
+        SyncLock ozkodacklist1
         ozkodacklist1.Clear()
         ozkodacklist2.Clear()
         ozkodacklist3.Clear()
@@ -218,6 +221,7 @@ Public Class siparis
         Catch ex As Exception
             connc.Close()
         End Try
+        End SyncLock
 
 
     End Sub
@@ -302,7 +306,7 @@ Public Class siparis
                 rdr.GetValues(rowValue) 'Get the RowValue based on ColumnCount
                 json.Append(ecekstr)
                 For j = 0 To columnCount
-                    json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), Replace(rowValue(j).ToString(), My.Resources.tirnak, "'"))
+                    json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(Replace(rowValue(j).ToString(), My.Resources.tirnak, "'")))
                     prefixstr = ","
                 Next
                 json.Append("}")
@@ -311,7 +315,7 @@ Public Class siparis
             Return json.ToString()
 
         Catch
-            Return ""
+            Throw
         End Try
     End Function
     Private Shared Function ConvertDataReaderToJSON_RST(ByVal rdr As SqlDataReader) As String
@@ -330,17 +334,17 @@ Public Class siparis
                 json.Append(ecekstr)
                 For j = 0 To columnCount
                     If column(j) = "OZKOD1" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), ozkodackbul("1", rowValue(j).ToString()))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("1", rowValue(j).ToString())))
                     ElseIf column(j) = "OZKOD2" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), ozkodackbul("2", rowValue(j).ToString()))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("2", rowValue(j).ToString())))
                     ElseIf column(j) = "OZKOD3" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), ozkodackbul("3", rowValue(j).ToString()))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("3", rowValue(j).ToString())))
                     ElseIf column(j) = "OZKOD4" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), ozkodackbul("4", rowValue(j).ToString()))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("4", rowValue(j).ToString())))
                     ElseIf column(j) = "OZKOD5" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), ozkodackbul("5", rowValue(j).ToString()))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("5", rowValue(j).ToString())))
                     Else
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), Replace(rowValue(j).ToString(), My.Resources.tirnak, "'"))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(Replace(rowValue(j).ToString(), My.Resources.tirnak, "'")))
                     End If
                     prefixstr = ","
                 Next
@@ -350,7 +354,7 @@ Public Class siparis
             Return json.ToString()
 
         Catch
-            Return ""
+            Throw
         End Try
     End Function
     Public Function colonayarla() As String
@@ -530,7 +534,7 @@ Public Class siparis
             connc.Close()
             HttpContext.Current.Session("urungirisurunkod") = ""
         Catch ex As Exception
-
+            connc.Close()
             Return "<err>" & Err.Description
         End Try
 
@@ -540,6 +544,7 @@ Public Class siparis
     Public Shared Function SiralamaSql(order1 As String, order2 As String, order3 As String, order4 As String, orderascdesc As String) As String
         Dim ordersql As String = ""
         Dim ordercolonlist As New List(Of String)
+        Dim ordervalue(4) As String
         ordervalue(0) = orderascdesc
         ordervalue(1) = order1
         ordervalue(2) = order2
@@ -673,6 +678,7 @@ Public Class siparis
         End Try
     End Function
     Public Shared Function ozkodackbul(ozkodno As String, ozkodkod As String) As String
+        SyncLock ozkodacklist1
         If ozkodno = "1" Then
             Try
                 For f As Integer = 0 To ozkodacklist1.Count - 1
@@ -728,6 +734,7 @@ Public Class siparis
                 Return ""
             End Try
         End If
+        End SyncLock
 
         Return ""
 
@@ -961,7 +968,7 @@ Public Class siparis
                     ecekstrr = ConvertDataReaderToJSON(readerc)
                 Catch ex As Exception
                     connc.Close()
-                    Return ""
+                    Return "<err>" & Err.Description
                 End Try
                 connc.Close()
                 If ecekstrr <> "" Then
@@ -1033,6 +1040,7 @@ Public Class siparis
                 connsiparisc.Close()
                 Return ""
             End Try
+            Try
             guncellemekayitsayac = 0
             cmdsiparisc.Parameters.Clear()
             cmdsiparisc.Parameters.AddWithValue("@KOD", UCase(stokkodlist(guncsayi)))
@@ -1098,6 +1106,11 @@ Public Class siparis
                 End If
                 cmdsiparisc.ExecuteNonQuery()
             End If
+            Catch ex As Exception
+                connc.Close()
+                connsiparisc.Close()
+                Return "<err>" & Err.Description
+            End Try
 
         Next
         connc.Close()
@@ -1123,6 +1136,7 @@ Public Class siparis
         connc.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
         connc.Open()
         cmdc.Connection = connc
+        Try
         cmdc.Parameters.AddWithValue("@ID", id & "")
         cmdc.CommandText = "Select * From SIPARIS SIP WHERE ID=@ID"
         readerc = cmdc.ExecuteReader()
@@ -1134,7 +1148,6 @@ Public Class siparis
             miktarintekmagaza5 = readerc("MIKTAR5")
         End While
         readerc.Close()
-        Try
             If HttpContext.Current.Request.Cookies("evimcerez")("mgz") = "1" And miktarintekmagaza1 > 0 Then
                 miktarintekmagaza1 = 0
                 cmdc.CommandText = "UPDATE SIPARIS SET MIKTAR1='0' WHERE ID=@ID"

@@ -26,7 +26,7 @@ Public Class ayargiris
         sqlcmd_giris.CommandText = "Select TOP 1 * From KULLANICI ORDER BY id ASC"
         sqlreader_giris = sqlcmd_giris.ExecuteReader
         sqlreader_giris.Read()
-        If (password.Text = sqlreader_giris("PASS").ToString) Then
+        If (sqlreader_giris.HasRows AndAlso sifredogru(password.Text, sqlreader_giris("PASS").ToString)) Then
             Session.Timeout = 1440
             Session("admingiris") = "1"
             sqlreader_giris.Close()

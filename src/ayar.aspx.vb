@@ -26,7 +26,7 @@ Public Class ayar
             sqloku()
             fiyattanimoku()
         End If
-        girisbilgi = "<i class=""fa fa-user fa-fw"" style=""color: #ff6a00;""></i>" + HttpUtility.HtmlEncode(Request.Cookies("evimcerez")("user")) + "<br /><i class=""fa fa-home fa-fw"" style=""color: #ff6a00;""></i>" + HttpUtility.HtmlEncode(Request.Cookies("evimcerez")("mgzack"))
+        girisbilgi = "<i class=""fa fa-user fa-fw"" style=""color: #ff6a00;""></i>" + HttpUtility.HtmlEncode(Request.Cookies("evimcerez")?("user")) + "<br /><i class=""fa fa-home fa-fw"" style=""color: #ff6a00;""></i>" + HttpUtility.HtmlEncode(Request.Cookies("evimcerez")?("mgzack"))
     End Sub
     Sub menuayarla()
         Dim baglanti As New SqlClient.SqlConnection
@@ -36,7 +36,7 @@ Public Class ayar
         baglanti.Open()
         komut.Connection = baglanti
         komut.CommandText = "Select * From KULLANICI WHERE id=@id"
-        komut.Parameters.AddWithValue("@id", If(Request.Cookies("evimcerez")("girisid"), ""))
+        komut.Parameters.AddWithValue("@id", If(Request.Cookies("evimcerez")?("girisid"), ""))
         oku = komut.ExecuteReader
         While oku.Read
             If Mid(oku("YETKI").ToString(), 3, 1) <> "1" Then
@@ -48,6 +48,8 @@ Public Class ayar
                 aCookie.Values("magaza") = ""
                 aCookie.Expires = DateTime.Now.AddYears(1)
                 Response.Cookies.Add(aCookie)
+                oku.Close()
+                baglanti.Close()
                 Response.Redirect("Giris.aspx")
             End If
             menustr += " <li><a href=""Default.aspx""><i class=""fa fa-home"" style=""color: #ff6a00;""></i>&nbsp;&nbsp;Ana Sayfa</a></li>"
@@ -72,9 +74,9 @@ Public Class ayar
                 aCookie.Values("magaza") = ""
                 aCookie.Expires = DateTime.Now.AddYears(1)
                 Response.Cookies.Add(aCookie)
-                Response.Redirect("Giris.aspx")
                 oku.Close()
                 baglanti.Close()
+                Response.Redirect("Giris.aspx")
                 Exit Sub
             End If
             Exit While
@@ -390,11 +392,11 @@ Public Class ayar
             oku = komut.ExecuteReader
             While oku.Read
                 kayit += 1
-                If kayit = 1 Then mgz1.Text = oku("MGZ").ToString
-                If kayit = 2 Then mgz2.Text = oku("MGZ").ToString
-                If kayit = 3 Then mgz3.Text = oku("MGZ").ToString
-                If kayit = 4 Then mgz4.Text = oku("MGZ").ToString
-                If kayit = 5 Then mgz5.Text = oku("MGZ").ToString
+                If oku("id").ToString = "1" Then mgz1.Text = oku("MGZ").ToString
+                If oku("id").ToString = "2" Then mgz2.Text = oku("MGZ").ToString
+                If oku("id").ToString = "3" Then mgz3.Text = oku("MGZ").ToString
+                If oku("id").ToString = "4" Then mgz4.Text = oku("MGZ").ToString
+                If oku("id").ToString = "5" Then mgz5.Text = oku("MGZ").ToString
 
                 If oku("MGZ").ToString <> "" Then
                     mgzlist1.Items.Add(New ListItem(oku("MGZ").ToString, oku("id").ToString))
@@ -468,7 +470,15 @@ Public Class ayar
         baglanti.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
         baglanti.Open()
         komut.Connection = baglanti
+        komut.Transaction = baglanti.BeginTransaction()
         Try
+            ' the password fields are not sent to the browser: an empty one keeps the user's password
+            komut.CommandText = "Select * From KULLANICI"
+            Dim eski As SqlClient.SqlDataReader = komut.ExecuteReader()
+            While eski.Read()
+                eskisifre(eski("id").ToString()) = eski("PASS").ToString()
+            End While
+            eski.Close()
             komut.CommandText = "Delete From KULLANICI"
             komut.ExecuteNonQuery()
             Dim kulanici As String = ""
@@ -491,12 +501,12 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist1.Items.Count - 1
                 If mgzlist1.Items(I).Selected = True Then
-                    mgzlanici = mgzlanici & "-" & I + 1 & "-"
+                    mgzlanici = mgzlanici & "-" & mgzlist1.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user1.Text)
-            komut.Parameters.AddWithValue("@pas", pas1.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("1", pas1.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('1',@kul,@pas,'" & kulanici & "','" & mgzlanici & "')"
             komut.ExecuteNonQuery()
 
@@ -511,12 +521,12 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist2.Items.Count - 1
                 If mgzlist2.Items(I).Selected = True Then
-                    magaza = magaza & "-" & I + 1 & "-"
+                    magaza = magaza & "-" & mgzlist2.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user2.Text)
-            komut.Parameters.AddWithValue("@pas", pas2.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("2", pas2.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('2',@kul,@pas,'" & yetki & "','" & magaza & "')"
             komut.ExecuteNonQuery()
 
@@ -531,12 +541,12 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist3.Items.Count - 1
                 If mgzlist3.Items(I).Selected = True Then
-                    mlanici = mlanici & "-" & I + 1 & "-"
+                    mlanici = mlanici & "-" & mgzlist3.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user3.Text)
-            komut.Parameters.AddWithValue("@pas", pas3.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("3", pas3.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('3',@kul,@pas,'" & ulanici & "','" & mlanici & "')"
             komut.ExecuteNonQuery()
 
@@ -553,12 +563,12 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist4.Items.Count - 1
                 If mgzlist4.Items(I).Selected = True Then
-                    magaza = magaza & "-" & I + 1 & "-"
+                    magaza = magaza & "-" & mgzlist4.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user4.Text)
-            komut.Parameters.AddWithValue("@pas", pas4.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("4", pas4.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('4',@kul,@pas,'" & yetki & "','" & magaza & "')"
             komut.ExecuteNonQuery()
 
@@ -575,12 +585,12 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist5.Items.Count - 1
                 If mgzlist5.Items(I).Selected = True Then
-                    mlanici = mlanici & "-" & I + 1 & "-"
+                    mlanici = mlanici & "-" & mgzlist5.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user5.Text)
-            komut.Parameters.AddWithValue("@pas", pas5.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("5", pas5.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('5',@kul,@pas,'" & ulanici & "','" & mlanici & "')"
             komut.ExecuteNonQuery()
 
@@ -597,12 +607,12 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist6.Items.Count - 1
                 If mgzlist6.Items(I).Selected = True Then
-                    magaza = magaza & "-" & I + 1 & "-"
+                    magaza = magaza & "-" & mgzlist6.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user6.Text)
-            komut.Parameters.AddWithValue("@pas", pas6.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("6", pas6.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('6',@kul,@pas,'" & yetki & "','" & magaza & "')"
             komut.ExecuteNonQuery()
 
@@ -619,12 +629,12 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist7.Items.Count - 1
                 If mgzlist7.Items(I).Selected = True Then
-                    mlanici = mlanici & "-" & I + 1 & "-"
+                    mlanici = mlanici & "-" & mgzlist7.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user7.Text)
-            komut.Parameters.AddWithValue("@pas", pas7.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("7", pas7.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('7',@kul,@pas,'" & ulanici & "','" & mlanici & "')"
             komut.ExecuteNonQuery()
 
@@ -641,12 +651,12 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist8.Items.Count - 1
                 If mgzlist8.Items(I).Selected = True Then
-                    magaza = magaza & "-" & I + 1 & "-"
+                    magaza = magaza & "-" & mgzlist8.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user8.Text)
-            komut.Parameters.AddWithValue("@pas", pas8.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("8", pas8.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('8',@kul,@pas,'" & yetki & "','" & magaza & "')"
             komut.ExecuteNonQuery()
 
@@ -663,12 +673,12 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist9.Items.Count - 1
                 If mgzlist9.Items(I).Selected = True Then
-                    mlanici = mlanici & "-" & I + 1 & "-"
+                    mlanici = mlanici & "-" & mgzlist9.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user9.Text)
-            komut.Parameters.AddWithValue("@pas", pas9.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("9", pas9.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('9',@kul,@pas,'" & ulanici & "','" & mlanici & "')"
             komut.ExecuteNonQuery()
 
@@ -683,13 +693,13 @@ Public Class ayar
 
             For I As Int32 = 0 To mgzlist10.Items.Count - 1
                 If mgzlist10.Items(I).Selected = True Then
-                    magaza10 = magaza10 & "-" & I + 1 & "-"
+                    magaza10 = magaza10 & "-" & mgzlist10.Items(I).Value & "-"
                 End If
             Next
 
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user10.Text)
-            komut.Parameters.AddWithValue("@pas", pas10.Text)
+            komut.Parameters.AddWithValue("@pas", sifre("10", pas10.Text))
             komut.CommandText = "INSERT INTO KULLANICI VALUES('10',@kul,@pas,'" & yetki10 & "','" & magaza10 & "')"
             komut.ExecuteNonQuery()
 
@@ -726,6 +736,7 @@ Public Class ayar
                 komut.CommandText = "INSERT INTO MGZ VALUES('5',@mgz,'')"
                 komut.ExecuteNonQuery()
             End If
+            komut.Transaction.Commit()
 
             baglanti.Close()
 
@@ -756,11 +767,20 @@ Public Class ayar
             WriteINI("Genel", "listesatir", listesatir.Text, System.Web.HttpContext.Current.Server.MapPath("~") & "\setting.ini")
             peroku()
             sqloku()
-        Catch
+        Catch ex As Exception
+            komut.Transaction?.Rollback()
             baglanti.Close()
+            ClientScript.RegisterStartupScript(Me.GetType(), "hata", "alert(" & HttpUtility.JavaScriptStringEncode(ex.Message, True) & ");", True)
         End Try
 
     End Sub
+
+    Private eskisifre As New Dictionary(Of String, String)
+
+    Private Function sifre(ByVal id As String, ByVal yeni As String) As String
+        If yeni = "" AndAlso eskisifre.ContainsKey(id) Then yeni = eskisifre(id)
+        Return sifreozet(yeni)
+    End Function
 
     Private Sub cikisbutton_Click(sender As Object, e As EventArgs) Handles cikisbutton.Click
         Session("admingiris") = ""

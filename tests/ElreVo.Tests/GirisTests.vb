@@ -24,6 +24,21 @@ Public Class GirisTests
     End Sub
 
     <Fact>
+    Public Sub J1_Imzasiz_ya_da_degistirilmis_cerez_giris_sayilmaz()
+        Dim s = Site.Girisli("YONETICI", "1234")
+        Assert.Equal("ok", s.Cagir("Default.aspx", "menseitamam", "GD004", "IT-İTALYA"))
+        Dim imzali = s.Cerezler.GetCookies(New Uri(Site.Adres))("evimcerez").Value
+        For Each sahte In {imzali.Replace("girisid=1", "girisid=2"), "giris=1&girisid=1&user=YONETICI&mgz=1&mgzack=MERKEZ", Nothing}
+            Dim f As New Site()
+            If sahte IsNot Nothing Then f.Cerezler.Add(New Uri(Site.Adres), New Net.Cookie("evimcerez", sahte))
+            f.Getir("Default.aspx")
+            Assert.EndsWith("/Giris.aspx", f.SonAdres)
+            Assert.Equal(Net.HttpStatusCode.Forbidden, f.CagirHam("Default.aspx", "menseitamam", "GD004", "XX-SAHTE").StatusCode)
+        Next
+        Assert.Equal("IT", Site.Satirlar(s.Cagir("Default.aspx", "BarkodKodAckAramaData", "8690000000048"))(0)("STKDISMENSEI"))
+    End Sub
+
+    <Fact>
     Public Sub J2_Cikis_cerezi_siler_ve_girise_doner()
         Dim s = Site.Girisli("YONETICI", "1234")
         s.Getir("Cikis.aspx")
@@ -50,6 +65,9 @@ Public Class GirisTests
         Dim s As New Site()
         s.Getir("Default.aspx")
         Assert.EndsWith("/Giris.aspx", s.SonAdres)
+        Dim tarayicisiz As New Site("")
+        tarayicisiz.Getir("Default.aspx")
+        Assert.EndsWith("/Giris.aspx", tarayicisiz.SonAdres)
         Dim telefon As New Site("Mozilla/5.0 (Linux; Android 14; Pixel 8) AppleWebKit/537.36 Chrome/156.0 Mobile Safari/537.36")
         telefon.GirisYap("YONETICI", "1234", "1")
         Assert.Contains("id=""indirlink""", telefon.Getir("Default.aspx"))
@@ -67,6 +85,7 @@ Public Class GirisTests
         Assert.Equal("GIDA", barkod(0)("STKOZKOD1"))
         Assert.Equal("8690000000017", barkod(0)("STOKBARKOD"))
         Assert.Equal({"TM001", "TM002"}, Site.Satirlar(s.Cagir("Default.aspx", "BarkodKodAckAramaData", "tm0")).Select(Function(r) r("STKKOD")))
+        Assert.DoesNotContain("TM001", s.Getir("BarkodKodAckAramaData.txt"))
         Dim parcali = Site.Satirlar(s.Cagir("Default.aspx", "BarkodKodAckAramaData", "zeytin*sızma"))
         Assert.Equal("GD003", Assert.Single(parcali)("STKKOD"))
         Assert.Equal("1.249,50", parcali(0)("SATFIYAT"))
@@ -85,6 +104,8 @@ Public Class GirisTests
     <Fact>
     Public Sub J6_Mensei_kaydedilir_ve_yeni_aramada_gorunur()
         Dim s = Site.Girisli("YONETICI", "1234")
+        Assert.Equal("ok", s.Cagir("Default.aspx", "menseitamam", "GD004", "TR\34-İSTANBUL"))
+        Assert.Equal("TR\34", Site.Satirlar(s.Cagir("Default.aspx", "BarkodKodAckAramaData", "8690000000048"))(0)("STKDISMENSEI"))
         Assert.Equal("ok", s.Cagir("Default.aspx", "menseitamam", "GD004", "IT-İTALYA"))
         Assert.Equal("IT", Site.Satirlar(s.Cagir("Default.aspx", "BarkodKodAckAramaData", "8690000000048"))(0)("STKDISMENSEI"))
     End Sub

@@ -19,7 +19,7 @@ Public Class Site
         ' The store's name travels in the login cookie as UTF-8, as a browser keeps it.
         Dim isleyici As New SocketsHttpHandler With {.CookieContainer = Cerezler, .RequestHeaderEncodingSelector = Function(a, r) Encoding.UTF8, .ResponseHeaderEncodingSelector = Function(a, r) Encoding.UTF8}
         istemci = New HttpClient(isleyici) With {.BaseAddress = New Uri(Adres)}
-        istemci.DefaultRequestHeaders.Add("User-Agent", tarayici)
+        If tarayici <> "" Then istemci.DefaultRequestHeaders.Add("User-Agent", tarayici)
     End Sub
 
     Public Shared Function Girisli(kullanici As String, sifre As String, Optional magaza As String = "1") As Site
@@ -78,16 +78,21 @@ Public Class Site
 
     ' A page method as PageMethods calls it: a JSON post to Page.aspx/Method, answered with {"d": ...}.
     Public Function Cagir(sayfa As String, yontem As String, ParamArray degerler() As String) As String
+        Dim cevap = CagirHam(sayfa, yontem, degerler)
+        Dim metin = cevap.Content.ReadAsStringAsync().Result
+        Assert.True(cevap.IsSuccessStatusCode, metin)
+        Return JsonDocument.Parse(metin).RootElement.GetProperty("d").GetString()
+    End Function
+
+    ' The same call, answered as it is (a refused call is no success).
+    Public Function CagirHam(sayfa As String, yontem As String, ParamArray degerler() As String) As HttpResponseMessage
         Dim adlar = YontemParametreleri(sayfa, yontem)
         Dim govde As New Dictionary(Of String, String)
         For i = 0 To adlar.Count - 1
             govde(adlar(i)) = degerler(i)
         Next
         Dim icerik As New StringContent(JsonSerializer.Serialize(govde), Encoding.UTF8, "application/json")
-        Dim cevap = istemci.PostAsync(sayfa & "/" & yontem, icerik).Result
-        Dim metin = cevap.Content.ReadAsStringAsync().Result
-        Assert.True(cevap.IsSuccessStatusCode, metin)
-        Return JsonDocument.Parse(metin).RootElement.GetProperty("d").GetString()
+        Return istemci.PostAsync(sayfa & "/" & yontem, icerik).Result
     End Function
 
     ' The parameter names come from the page's own PageMethods proxy, as the browser's script sees them.

@@ -1,0 +1,1 @@
+<%@ Application Language="VB" Inherits="ElreVo.Global_asax" %>
