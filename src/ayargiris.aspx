@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="ayar.2.aspx.vb" Inherits="ElreVo.ayargiris" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="ayargiris.aspx.vb" Inherits="ElreVo.ayargiris" %>
 <!DOCTYPE html>
 <html>
 <head>
