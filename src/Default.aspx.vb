@@ -186,9 +186,9 @@ Public Class _Default
             End If
             If (bulunan = 0) Then
                 If (InStr(barkodkodack, "*") > 0) Then
-                    Dim devaminull As String() = barkodkodack.Split("*"c)
+                    Dim kelimeler As String() = barkodkodack.Split("*"c)
                     Dim sira As Integer = 0
-                    For Each s As String In devaminull
+                    For Each s As String In kelimeler
                         filtre += " AND (STK.STKCINSI LIKE @ARA" & sira & ")"
                         sqlcmd_giris.Parameters.AddWithValue("@ARA" & sira, "%" & UCase(Trim(s)) & "%")
                         sira += 1

@@ -1072,7 +1072,7 @@ Public Class Satinalma
         HttpContext.Current.Session("urungirisurunkod") = ""
         Dim kodaciklisteal As String()
         kodaciklisteal = stkodlari.Split(","c)
-        Dim numbersinput = kodaciklisteal.ToList()
+        Dim stokkodlist = kodaciklisteal.ToList()
         Dim kayidivar As Integer = 0
         Dim sqlconn As New SqlConnection
         Dim sqldr As SqlDataReader                  'sqlreader tanımlıyouz
@@ -1096,12 +1096,12 @@ Public Class Satinalma
         rstconn.Open()
         rstcmd.Connection = rstconn
 
-        For i As Integer = 0 To numbersinput.Count - 1
+        For i As Integer = 0 To stokkodlist.Count - 1
             'listekod(tek ana kod)'
             Array.Clear(kodcarray, 0, kodcarray.Length)
             Try
                 sqlcmd.Parameters.Clear()
-                sqlcmd.Parameters.AddWithValue("@KOD", UCase(numbersinput(i)))
+                sqlcmd.Parameters.AddWithValue("@KOD", UCase(stokkodlist(i)))
                 sqlcmd.CommandText = "Select (Select STKFIYTUTAR From STKFIYAT FIY  WITH(NOLOCK) WHERE FIY.STKFIYSTKKOD = STK.STKKOD AND FIY.STKFIYNO = '" & satisfiyatno & "') AS SATFIYAT," & _
                 "(Select STKFIYTUTAR From STKFIYAT FIY  WITH(NOLOCK) WHERE FIY.STKFIYSTKKOD = STK.STKKOD AND FIY.STKFIYNO = '" & alisfiyatno & "') AS ALFIYAT," & _
                 "* From STKKART STK WITH(NOLOCK) WHERE STK.STKKOD=@KOD"
@@ -1134,7 +1134,7 @@ Public Class Satinalma
 
             kayidivar = 0
             rstcmd.Parameters.Clear()
-            rstcmd.Parameters.AddWithValue("@KOD", UCase(numbersinput(i)))
+            rstcmd.Parameters.AddWithValue("@KOD", UCase(stokkodlist(i)))
             rstcmd.Parameters.AddWithValue("@CONT", islemzamani)
             rstcmd.CommandText = "Select * From SIPARIS SIP WITH(NOLOCK) WHERE SIP.KOD=@KOD"
             sqldr = rstcmd.ExecuteReader()

@@ -69,15 +69,15 @@ Public Class SatinalmaGenel
         okuyucu = komut.ExecuteReader
         Do While okuyucu.Read
             If Mid(okuyucu("YETKI").ToString, 2, 1) <> "1" Then
-                Dim myCookie As New System.Web.HttpCookie("evimcerez")
-                myCookie("giris") = ""
+                Dim evimcerez As New System.Web.HttpCookie("evimcerez")
+                evimcerez("giris") = ""
 
-                myCookie("girisid") = ""
-                myCookie("giriskul") = ""
-                myCookie("yetki") = ""
-                myCookie("magaza") = ""
-                myCookie.Expires = DateTime.Now.AddYears(1)
-                Response.Cookies.Add(myCookie)
+                evimcerez("girisid") = ""
+                evimcerez("giriskul") = ""
+                evimcerez("yetki") = ""
+                evimcerez("magaza") = ""
+                evimcerez.Expires = DateTime.Now.AddYears(1)
+                Response.Cookies.Add(evimcerez)
                 okuyucu.Close()
                 baglan.Close()
                 Response.Redirect("Giris.aspx")
@@ -98,15 +98,15 @@ Public Class SatinalmaGenel
 
             End If
             If InStr(okuyucu("MGZ").ToString, "-" & Request.Cookies("evimcerez")("mgz") & "-") = 0 Then
-                Dim myCookie As New System.Web.HttpCookie("evimcerez")
-                myCookie("giris") = ""
+                Dim evimcerez As New System.Web.HttpCookie("evimcerez")
+                evimcerez("giris") = ""
 
-                myCookie("girisid") = ""
-                myCookie("giriskul") = ""
-                myCookie("yetki") = ""
-                myCookie("magaza") = ""
-                myCookie.Expires = DateTime.Now.AddYears(1)
-                Response.Cookies.Add(myCookie)
+                evimcerez("girisid") = ""
+                evimcerez("giriskul") = ""
+                evimcerez("yetki") = ""
+                evimcerez("magaza") = ""
+                evimcerez.Expires = DateTime.Now.AddYears(1)
+                Response.Cookies.Add(evimcerez)
                 okuyucu.Close()
                 baglan.Close()
                 Response.Redirect("Giris.aspx")
@@ -1009,8 +1009,8 @@ Public Class SatinalmaGenel
     Public Shared Function StokKodAckAramaTamam(stkodlari As String) As String
 
         System.Web.HttpContext.Current.Session("urungirisurunkodgenel") = ""
-        Dim mystring() As String = stkodlari.Split(","c)
-        Dim liststok As List(Of String) = mystring.ToList()
+        Dim stokkodlar() As String = stkodlari.Split(","c)
+        Dim liststok As List(Of String) = stokkodlar.ToList()
 
         Dim varmi As Integer = 0
         Dim siparisvarmi As Integer = 0
@@ -1019,7 +1019,7 @@ Public Class SatinalmaGenel
         Dim komut As New SqlCommand
         Dim baglan_rst As New SqlConnection
         Dim komut_rst As New SqlCommand
-        Dim obuzamankont As String = Now
+        Dim islemzamani As String = Now
         Dim yenilistesi(10) As String
 
         If sqlserveradial = "" Then readsetting()
@@ -1068,7 +1068,7 @@ Public Class SatinalmaGenel
             varmi = 0
             komut_rst.Parameters.Clear()
             komut_rst.Parameters.AddWithValue("@KOD", UCase(liststok(i)))
-            komut_rst.Parameters.AddWithValue("@CONT", obuzamankont)
+            komut_rst.Parameters.AddWithValue("@CONT", islemzamani)
             komut_rst.CommandText = "Select * From ALIM SIP WITH(NOLOCK) WHERE SIP.KOD=@KOD"
             okuyucu = komut_rst.ExecuteReader
             Do While okuyucu.Read
@@ -1113,7 +1113,7 @@ Public Class SatinalmaGenel
         Next i
         baglan.Close()
         baglan_rst.Close()
-        System.Web.HttpContext.Current.Session("urungirisurunkodgenel") = obuzamankont
+        System.Web.HttpContext.Current.Session("urungirisurunkodgenel") = islemzamani
         Return "ok"
     End Function
     <WebMethod()>

@@ -40,14 +40,14 @@ Public Class ayar
         oku = komut.ExecuteReader
         While oku.Read
             If Mid(oku("YETKI").ToString(), 3, 1) <> "1" Then
-                Dim aCookie As New HttpCookie("evimcerez")
-                aCookie.Values("giris") = ""
-                aCookie.Values("girisid") = ""
-                aCookie.Values("giriskul") = ""
-                aCookie.Values("yetki") = ""
-                aCookie.Values("magaza") = ""
-                aCookie.Expires = DateTime.Now.AddYears(1)
-                Response.Cookies.Add(aCookie)
+                Dim evimcerez As New HttpCookie("evimcerez")
+                evimcerez.Values("giris") = ""
+                evimcerez.Values("girisid") = ""
+                evimcerez.Values("giriskul") = ""
+                evimcerez.Values("yetki") = ""
+                evimcerez.Values("magaza") = ""
+                evimcerez.Expires = DateTime.Now.AddYears(1)
+                Response.Cookies.Add(evimcerez)
                 oku.Close()
                 baglanti.Close()
                 Response.Redirect("Giris.aspx")
@@ -66,14 +66,14 @@ Public Class ayar
             End If
 
             If InStr(oku("MGZ").ToString(), "-" & Request.Cookies("evimcerez")("mgz") & "-") <= 0 Then
-                Dim aCookie As New HttpCookie("evimcerez")
-                aCookie.Values("giris") = ""
-                aCookie.Values("girisid") = ""
-                aCookie.Values("giriskul") = ""
-                aCookie.Values("yetki") = ""
-                aCookie.Values("magaza") = ""
-                aCookie.Expires = DateTime.Now.AddYears(1)
-                Response.Cookies.Add(aCookie)
+                Dim evimcerez As New HttpCookie("evimcerez")
+                evimcerez.Values("giris") = ""
+                evimcerez.Values("girisid") = ""
+                evimcerez.Values("giriskul") = ""
+                evimcerez.Values("yetki") = ""
+                evimcerez.Values("magaza") = ""
+                evimcerez.Expires = DateTime.Now.AddYears(1)
+                Response.Cookies.Add(evimcerez)
                 oku.Close()
                 baglanti.Close()
                 Response.Redirect("Giris.aspx")
@@ -158,60 +158,60 @@ Public Class ayar
     Sub peroku()
         Dim komut As New SqlClient.SqlCommand
         Dim baglanti As New SqlClient.SqlConnection
-        Dim sozluk As SqlClient.SqlDataReader
+        Dim oku As SqlClient.SqlDataReader
         Dim k As Int32 = 0
         Try
             baglanti.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
             baglanti.Open()
             komut.Connection = baglanti
             komut.CommandText = "Select * From KULLANICI"
-            sozluk = komut.ExecuteReader
-            While sozluk.Read
+            oku = komut.ExecuteReader
+            While oku.Read
                 k += 1
                 If k = 1 Then
-                    user1.Text = sozluk("KUL").ToString
-                    pas1.Text = sozluk("PASS").ToString
+                    user1.Text = oku("KUL").ToString
+                    pas1.Text = oku("PASS").ToString
                 End If
                 If k = 2 Then
-                    user2.Text = sozluk("KUL").ToString
-                    pas2.Text = sozluk("PASS").ToString
+                    user2.Text = oku("KUL").ToString
+                    pas2.Text = oku("PASS").ToString
                 End If
                 If k = 3 Then
-                    user3.Text = sozluk("KUL").ToString
-                    pas3.Text = sozluk("PASS").ToString
+                    user3.Text = oku("KUL").ToString
+                    pas3.Text = oku("PASS").ToString
                 End If
                 If k = 4 Then
-                    user4.Text = sozluk("KUL").ToString
-                    pas4.Text = sozluk("PASS").ToString
+                    user4.Text = oku("KUL").ToString
+                    pas4.Text = oku("PASS").ToString
                 End If
                 If k = 5 Then
-                    user5.Text = sozluk("KUL").ToString
-                    pas5.Text = sozluk("PASS").ToString
+                    user5.Text = oku("KUL").ToString
+                    pas5.Text = oku("PASS").ToString
                 End If
                 If k = 6 Then
-                    user6.Text = sozluk("KUL").ToString
-                    pas6.Text = sozluk("PASS").ToString
+                    user6.Text = oku("KUL").ToString
+                    pas6.Text = oku("PASS").ToString
                 End If
                 If k = 7 Then
-                    user7.Text = sozluk("KUL").ToString
-                    pas7.Text = sozluk("PASS").ToString
+                    user7.Text = oku("KUL").ToString
+                    pas7.Text = oku("PASS").ToString
                 End If
                 If k = 8 Then
-                    user8.Text = sozluk("KUL").ToString
-                    pas8.Text = sozluk("PASS").ToString
+                    user8.Text = oku("KUL").ToString
+                    pas8.Text = oku("PASS").ToString
                 End If
                 If k = 9 Then
-                    user9.Text = sozluk("KUL").ToString
-                    pas9.Text = sozluk("PASS").ToString
+                    user9.Text = oku("KUL").ToString
+                    pas9.Text = oku("PASS").ToString
                 End If
                 If k = 10 Then
-                    user10.Text = sozluk("KUL").ToString
-                    pas10.Text = sozluk("PASS").ToString
+                    user10.Text = oku("KUL").ToString
+                    pas10.Text = oku("PASS").ToString
                 End If
-                magazaoku(k, sozluk("MGZ").ToString)
-                yetkioku(k, sozluk("YETKI").ToString)
+                magazaoku(k, oku("MGZ").ToString)
+                yetkioku(k, oku("YETKI").ToString)
             End While
-            sozluk.Close()
+            oku.Close()
             baglanti.Close()
         Catch
         End Try
@@ -481,33 +481,33 @@ Public Class ayar
             eski.Close()
             komut.CommandText = "Delete From KULLANICI"
             komut.ExecuteNonQuery()
-            Dim kulanici As String = ""
-            Dim mgzlanici As String = ""
+            Dim yetki1 As String = ""
+            Dim magaza1 As String = ""
             Dim yetki As String = ""
             Dim magaza As String = ""
-            Dim ulanici As String = ""
-            Dim mlanici As String = ""
+            Dim yetkitek As String = ""
+            Dim magazatek As String = ""
             Dim yetki10 As String = ""
             Dim magaza10 As String = ""
 
 
             For I As Int32 = 0 To yetkilist1.Items.Count - 1
                 If yetkilist1.Items(I).Selected = True Then
-                    kulanici = kulanici & "1"
+                    yetki1 = yetki1 & "1"
                 Else
-                    kulanici = kulanici & "0"
+                    yetki1 = yetki1 & "0"
                 End If
             Next
 
             For I As Int32 = 0 To mgzlist1.Items.Count - 1
                 If mgzlist1.Items(I).Selected = True Then
-                    mgzlanici = mgzlanici & "-" & mgzlist1.Items(I).Value & "-"
+                    magaza1 = magaza1 & "-" & mgzlist1.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user1.Text)
             komut.Parameters.AddWithValue("@pas", sifre("1", pas1.Text))
-            komut.CommandText = "INSERT INTO KULLANICI VALUES('1',@kul,@pas,'" & kulanici & "','" & mgzlanici & "')"
+            komut.CommandText = "INSERT INTO KULLANICI VALUES('1',@kul,@pas,'" & yetki1 & "','" & magaza1 & "')"
             komut.ExecuteNonQuery()
 
 
@@ -533,21 +533,21 @@ Public Class ayar
 
             For I As Int32 = 0 To yetkilist3.Items.Count - 1
                 If yetkilist3.Items(I).Selected = True Then
-                    ulanici = ulanici & "1"
+                    yetkitek = yetkitek & "1"
                 Else
-                    ulanici = ulanici & "0"
+                    yetkitek = yetkitek & "0"
                 End If
             Next
 
             For I As Int32 = 0 To mgzlist3.Items.Count - 1
                 If mgzlist3.Items(I).Selected = True Then
-                    mlanici = mlanici & "-" & mgzlist3.Items(I).Value & "-"
+                    magazatek = magazatek & "-" & mgzlist3.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user3.Text)
             komut.Parameters.AddWithValue("@pas", sifre("3", pas3.Text))
-            komut.CommandText = "INSERT INTO KULLANICI VALUES('3',@kul,@pas,'" & ulanici & "','" & mlanici & "')"
+            komut.CommandText = "INSERT INTO KULLANICI VALUES('3',@kul,@pas,'" & yetkitek & "','" & magazatek & "')"
             komut.ExecuteNonQuery()
 
 
@@ -573,25 +573,25 @@ Public Class ayar
             komut.ExecuteNonQuery()
 
 
-            ulanici = ""
-            mlanici = ""
+            yetkitek = ""
+            magazatek = ""
             For I As Int32 = 0 To yetkilist5.Items.Count - 1
                 If yetkilist5.Items(I).Selected = True Then
-                    ulanici = ulanici & "1"
+                    yetkitek = yetkitek & "1"
                 Else
-                    ulanici = ulanici & "0"
+                    yetkitek = yetkitek & "0"
                 End If
             Next
 
             For I As Int32 = 0 To mgzlist5.Items.Count - 1
                 If mgzlist5.Items(I).Selected = True Then
-                    mlanici = mlanici & "-" & mgzlist5.Items(I).Value & "-"
+                    magazatek = magazatek & "-" & mgzlist5.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user5.Text)
             komut.Parameters.AddWithValue("@pas", sifre("5", pas5.Text))
-            komut.CommandText = "INSERT INTO KULLANICI VALUES('5',@kul,@pas,'" & ulanici & "','" & mlanici & "')"
+            komut.CommandText = "INSERT INTO KULLANICI VALUES('5',@kul,@pas,'" & yetkitek & "','" & magazatek & "')"
             komut.ExecuteNonQuery()
 
 
@@ -617,25 +617,25 @@ Public Class ayar
             komut.ExecuteNonQuery()
 
 
-            ulanici = ""
-            mlanici = ""
+            yetkitek = ""
+            magazatek = ""
             For I As Int32 = 0 To yetkilist7.Items.Count - 1
                 If yetkilist7.Items(I).Selected = True Then
-                    ulanici = ulanici & "1"
+                    yetkitek = yetkitek & "1"
                 Else
-                    ulanici = ulanici & "0"
+                    yetkitek = yetkitek & "0"
                 End If
             Next
 
             For I As Int32 = 0 To mgzlist7.Items.Count - 1
                 If mgzlist7.Items(I).Selected = True Then
-                    mlanici = mlanici & "-" & mgzlist7.Items(I).Value & "-"
+                    magazatek = magazatek & "-" & mgzlist7.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user7.Text)
             komut.Parameters.AddWithValue("@pas", sifre("7", pas7.Text))
-            komut.CommandText = "INSERT INTO KULLANICI VALUES('7',@kul,@pas,'" & ulanici & "','" & mlanici & "')"
+            komut.CommandText = "INSERT INTO KULLANICI VALUES('7',@kul,@pas,'" & yetkitek & "','" & magazatek & "')"
             komut.ExecuteNonQuery()
 
 
@@ -661,25 +661,25 @@ Public Class ayar
             komut.ExecuteNonQuery()
 
 
-            ulanici = ""
-            mlanici = ""
+            yetkitek = ""
+            magazatek = ""
             For I As Int32 = 0 To yetkilist9.Items.Count - 1
                 If yetkilist9.Items(I).Selected = True Then
-                    ulanici = ulanici & "1"
+                    yetkitek = yetkitek & "1"
                 Else
-                    ulanici = ulanici & "0"
+                    yetkitek = yetkitek & "0"
                 End If
             Next
 
             For I As Int32 = 0 To mgzlist9.Items.Count - 1
                 If mgzlist9.Items(I).Selected = True Then
-                    mlanici = mlanici & "-" & mgzlist9.Items(I).Value & "-"
+                    magazatek = magazatek & "-" & mgzlist9.Items(I).Value & "-"
                 End If
             Next
             komut.Parameters.Clear()
             komut.Parameters.AddWithValue("@kul", user9.Text)
             komut.Parameters.AddWithValue("@pas", sifre("9", pas9.Text))
-            komut.CommandText = "INSERT INTO KULLANICI VALUES('9',@kul,@pas,'" & ulanici & "','" & mlanici & "')"
+            komut.CommandText = "INSERT INTO KULLANICI VALUES('9',@kul,@pas,'" & yetkitek & "','" & magazatek & "')"
             komut.ExecuteNonQuery()
 
 
