@@ -117,7 +117,6 @@ Public Class _Default
 
             Dim columns As Integer = rdr.FieldCount - 1
             Dim colNames(columns) As String
-            Dim objRow As Object
 
             For i As Integer = 0 To columns
                 colNames(i) = rdr.GetName(i)
@@ -154,7 +153,6 @@ Public Class _Default
         Dim sqlconn_giris As New SqlClient.SqlConnection
         Dim sqlreader_giris As SqlClient.SqlDataReader
         Dim sqlcmd_giris As New SqlClient.SqlCommand
-        Dim kod As String() = New String(4) {}
         Dim bulunan As Integer = 0
         Dim filtre As String = ""
         Dim sonuc As String = ""
@@ -166,7 +164,6 @@ Public Class _Default
             sqlconn_giris.Open()
             sqlcmd_giris.Connection = sqlconn_giris
             Dim barkodkod As String = ""
-            Dim barkod As String = ""
             sqlcmd_giris.CommandText = "Select * From STKBARKOD WITH(NOLOCK) WHERE STKBARKOD=@BARKOD"
             sqlcmd_giris.Parameters.AddWithValue("@BARKOD", If(UCase(barkodkodack), ""))
             sqlreader_giris = sqlcmd_giris.ExecuteReader
@@ -220,9 +217,6 @@ Public Class _Default
         Dim sqlconn_giris As New SqlClient.SqlConnection
         Dim sqlreader_giris As SqlClient.SqlDataReader
         Dim sqlcmd_giris As New SqlClient.SqlCommand
-        Dim kod As String() = New String(4) {}
-        Dim bulunan As Integer = 0
-        Dim filtre As String = ""
         Try
             If (sqlserveradial = "") Then
                 readsetting()
@@ -254,12 +248,11 @@ Public Class _Default
                         "Where RKONT.FIYATNO=" & "'" & satisfiyatno & "'  COLLATE Turkish_CI_AS ORDER BY RKONT.OZKOD1 ASC"
 
 
-            Dim sqlreader_giris2 As SqlClient.SqlDataReader
             Dim sonuc As String = ""
 
-            sqlreader_giris2 = sqlcmd_giris.ExecuteReader
-            sonuc = ConvertDataReaderToJSON(sqlreader_giris2)
-            sqlreader_giris2.Close()
+            sqlreader_giris = sqlcmd_giris.ExecuteReader
+            sonuc = ConvertDataReaderToJSON(sqlreader_giris)
+            sqlreader_giris.Close()
             sqlconn_giris.Close()
             If (sonuc <> "") Then
                 Return "<cok>" + sonuc
@@ -278,8 +271,7 @@ Public Class _Default
 
         
         Dim sqlconn2_giris As New SqlClient.SqlConnection
-        Dim sqlcmd2_giris As SqlClient.SqlCommand
-        sqlcmd2_giris = New SqlClient.SqlCommand
+        Dim sqlcmd2_giris As New SqlClient.SqlCommand
         If (sqlserveradial = "") Then
             readsetting()
         End If

@@ -2,7 +2,6 @@ Imports System.Data.SqlClient
 Imports System.Web.Services
 Imports System.Web.UI.WebControls
 Imports System.Web
-Imports MyModule1
 Imports System.Web.UI
 Imports System.Linq
 
@@ -316,7 +315,6 @@ Public Class Satinalma
     Public Function colonayarla() As String
         Dim colonindisleri As Integer = 0
         Dim visiblestr As String = ""
-        visiblestr = ""
         colonindisleri = colonindisleri + 1
         colonindexstr(1) = colonindisleri
 
@@ -423,7 +421,6 @@ Public Class Satinalma
         Dim sqlconn As New SqlConnection
         Dim sqldr As SqlDataReader                  'sqlreader tanımlıyouz
         Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
-        Dim sqlkayitsayisi As Integer = 0
         Dim jsonstr As String = ""
         Try
             If sqlserveradial = "" Then readsetting()
@@ -911,7 +908,6 @@ Public Class Satinalma
         Try
             Dim sqldr As SqlDataReader                  'sqlreader tanımlıyouz
             Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
-            Dim sqlkayitsayisi As Integer = 0
             Dim donusstr As String = ""
             Dim dgirentoplam As Double = 0
             Dim dcikantoplam As Double = 0
@@ -929,7 +925,6 @@ Public Class Satinalma
             sqldr = sqlcmd.ExecuteReader()
             Do While sqldr.Read
                 donusstr = donusstr & "<strong style=""color: #999999"">" & sqldr("FATHARCARKOD").ToString & ": " & sqldr("UNVAN").ToString & "</strong><br>" & Format(CDate(sqldr("FATHARTAR").ToString), "dd.MM.yyyy") & " &nbsp;&nbsp; <strong style=""color: #FF3300"">Tutar: " & Format(CDbl(sqldr("FATHARFIYAT").ToString), "###,###0.00") & "</strong> <strong style=""color: #FF6600""> &nbsp; &nbsp; &nbsp;Miktar: " & Format(CDbl(sqldr("FATHARMIKTAR").ToString), "###,###0.00") & " </strong>  <hr style=""padding: 2px; margin: 2px; margin: 2px""/>"
-                sqlkayitsayisi = sqlkayitsayisi + 1
             Loop
             sqldr.Close()
             sqlcmd.CommandText = "select sum(STKALACAK) AS TOTALS ,sum(STKBORC) AS TOTALS1 from STKMIZDEGER where STKKOD=@STKKOD AND STKRAKTIP='1'"
@@ -994,7 +989,6 @@ Public Class Satinalma
 
             '------------------------barkodkontrol------------------------'
             Dim kod As String = ""
-            Dim dosyayazisifre As String = ""
             'barkod dosyası kontrolü'
 
             sqlcmd.CommandText = "Select * From STKBARKOD WITH(NOLOCK) WHERE STKBARKOD=@BARKOD"
@@ -1070,8 +1064,7 @@ Public Class Satinalma
     <WebMethod()>
     Public Shared Function StokKodAckAramaTamam(stkodlari As String) As String
         HttpContext.Current.Session("urungirisurunkod") = ""
-        Dim kodaciklisteal As String()
-        kodaciklisteal = stkodlari.Split(","c)
+        Dim kodaciklisteal As String() = stkodlari.Split(","c)
         Dim stokkodlist = kodaciklisteal.ToList()
         Dim kayidivar As Integer = 0
         Dim sqlconn As New SqlConnection
@@ -1172,7 +1165,7 @@ Public Class Satinalma
             End If
             If kayidivar = 0 And kodcarray(1) <> "" Then
                 'kayıt yok, insert yap'
-                rstcmd.CommandText = "INSERT INTO SIPARIS" & " " & _
+                rstcmd.CommandText = "INSERT INTO SIPARIS " & _
                     "VALUES('2','1',@YKOD,@CINSI,@BIRIM,@M1,@M2,@M3,@M4,@M5,'0',''," & _
                     "@OZKOD1,@OZKOD2,@OZKOD3,@OZKOD4,@OZKOD5,@SATFIYAT,@ALFIYAT,@CONT)"
                 rstcmd.Parameters.AddWithValue("@YKOD", If(kodcarray(1), ""))
@@ -1205,20 +1198,13 @@ Public Class Satinalma
     <WebMethod()>
     Public Shared Function SiparisiSil(id As String) As String
         Dim sqlconn As New SqlConnection
-        Dim sqldr As SqlDataReader                  'sqlreader tanımlıyouz
         Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
-        Dim m1miktartop As Double = 0
-        Dim m2miktartop As Double = 0
-        Dim m3miktartop As Double = 0
-        Dim m4miktartop As Double = 0
-        Dim m5miktartop As Double = 0
         If sqlserveradial = "" Then readsetting()
         sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
         sqlconn.Open()
         sqlcmd.Connection = sqlconn
         Try
 
-            sqlcmd.Connection = sqlconn
             sqlcmd.CommandText = "DELETE FROM SIPARIS WHERE ID=@ID"
             sqlcmd.Parameters.AddWithValue("@ID", If(id, ""))
             sqlcmd.ExecuteNonQuery()
@@ -1233,15 +1219,13 @@ Public Class Satinalma
     <WebMethod()>
     Public Shared Function YeniUrunSaveData(kod As String, cinsi As String, miktar As String, aciklama As String) As String
         Dim sqlconn As New SqlConnection
-        Dim sqldr As SqlDataReader                  'sqlreader tanımlıyouz
         Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
-        Dim kodcarray(10) As String
         Try
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
             sqlconn.Open()
             sqlcmd.Connection = sqlconn
-            sqlcmd.CommandText = "INSERT INTO SIPARIS" & " " & "VALUES('2','1',@KOD,@CINSI,'ADET','0','0','0','0','0',@MIKTAR,@ACK,'','','','','','0','0','')"
+            sqlcmd.CommandText = "INSERT INTO SIPARIS VALUES('2','1',@KOD,@CINSI,'ADET','0','0','0','0','0',@MIKTAR,@ACK,'','','','','','0','0','')"
             sqlcmd.Parameters.AddWithValue("@KOD", If(kod, ""))
             sqlcmd.Parameters.AddWithValue("@CINSI", If(cinsi, ""))
             sqlcmd.Parameters.AddWithValue("@MIKTAR", If(miktar, ""))
@@ -1262,9 +1246,7 @@ Public Class Satinalma
     <WebMethod()>
     Public Shared Function OzelkodDegistir(ozelkod3str As String, selectid As String) As String
         Dim sqlconn As New SqlConnection
-        Dim sqldr As SqlDataReader                  'sqlreader tanımlıyouz
         Dim sqlcmd As New SqlCommand                'sqlcommand tanımlıyoruz
-        Dim kodcarray(10) As String
         Try
             If sqlserveradial = "" Then readsetting()
             sqlconn.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""

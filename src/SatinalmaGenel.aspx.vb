@@ -323,7 +323,6 @@ Public Class SatinalmaGenel
     Public Function colonayarla() As String
         Dim colonindex As Integer = 0
         Dim colonstr As String = ""
-        colonstr = ""
 
         colonindex = colonindex + 1
         colonindexstr(1) = colonindex
@@ -398,8 +397,6 @@ Public Class SatinalmaGenel
         Dim baglan As New SqlConnection
         Dim okuyucu As SqlDataReader
         Dim komut As New SqlCommand
-        Dim kayitadet As Integer = 0
-
         Dim jsonstring As String = ""
         Try
             If sqlserveradial = "" Then readsetting()
@@ -848,7 +845,6 @@ Public Class SatinalmaGenel
         Try
             Dim okuyucu As SqlDataReader
             Dim komut As New SqlCommand
-            Dim kayitadet As Integer = 0
 
             If sqlserveradial = "" Then readsetting()
             baglan.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqletaveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""
@@ -860,7 +856,6 @@ Public Class SatinalmaGenel
             okuyucu = komut.ExecuteReader
             Do While okuyucu.Read
                 txt = txt & "<strong style=""color: #999999"">" & okuyucu("FATHARCARKOD").ToString & ": " & okuyucu("UNVAN").ToString & "</strong><br>" & Format(CDate(okuyucu("FATHARTAR").ToString), "dd.MM.yyyy") & " &nbsp;&nbsp; <strong style=""color: #FF3300"">Tutar: " & (Format(CDbl(okuyucu("FATHARFIYAT").ToString), "###,###0.00")) & "</strong> <strong style=""color: #FF6600""> &nbsp; &nbsp; &nbsp;Miktar: " & (Format(CDbl(okuyucu("FATHARMIKTAR").ToString), "###,###0.00")) & " </strong>  <hr style=""padding: 2px; margin: 2px; margin: 2px""/>"
-                kayitadet = kayitadet + 1
             Loop
             okuyucu.Close()
             komut.CommandText = "select sum(STKALACAK) AS TOTALS ,sum(STKBORC) AS TOTALS1 from STKMIZDEGER where STKKOD=@STKKOD AND STKRAKTIP='1'"
@@ -922,7 +917,6 @@ Public Class SatinalmaGenel
 
             komut.Connection = baglan
             Dim stkodu As String = ""
-            Dim stbarkod As String = ""
             komut.CommandText = "Select * From STKBARKOD WITH(NOLOCK) WHERE STKBARKOD=@BARKOD"
             komut.Parameters.AddWithValue("@BARKOD", UCase(barkodkodack))
             okuyucu = komut.ExecuteReader
@@ -1141,8 +1135,6 @@ Public Class SatinalmaGenel
 
         Dim baglan_rst As New SqlConnection
         Dim komut_rst As New SqlCommand
-        Dim okuyucu_rst As SqlDataReader
-        Dim yenilistesi(10) As String
         Try
             If sqlserveradial = "" Then readsetting()
             baglan_rst.ConnectionString = "Data Source=" & sqlserveradial & "; Initial Catalog=" & sqlrstveritabanial & ";User ID=" & sqlserverkulal & "; Password=" & sqlserversifreal & ""

@@ -85,8 +85,7 @@ Public Class siparis
         readerc = cmdc.ExecuteReader()
         While readerc.Read()
             If Mid(readerc("YETKI").ToString(), 1, 1) <> "1" Then
-                Dim evimcerez As HttpCookie
-                evimcerez = New HttpCookie("evimcerez")
+                Dim evimcerez As New HttpCookie("evimcerez")
                 evimcerez("giris") = ""
                 evimcerez("girisid") = ""
                 evimcerez("giriskul") = ""
@@ -115,8 +114,7 @@ Public Class siparis
             End If
 
             If InStr(readerc("MGZ").ToString(), "-" & HttpContext.Current.Request.Cookies("evimcerez")("mgz") & "-") <= 0 Then
-                Dim evimcerez As HttpCookie
-                evimcerez = New HttpCookie("evimcerez")
+                Dim evimcerez As New HttpCookie("evimcerez")
                 evimcerez("giris") = ""
                 evimcerez("girisid") = ""
                 evimcerez("giriskul") = ""
@@ -360,7 +358,6 @@ Public Class siparis
     Public Function colonayarla() As String
         Dim kolonindex As Integer = 0
         Dim ecekstr As String = ""
-        ecekstr = ""
         ecekstr = ecekstr & "{ title: '', data: 'NO' },"
         ecekstr = ecekstr & "{ title: '', data: null, defaultContent: '<button type=" & ChrW(34) & "button" & ChrW(34) & " id=" & ChrW(34) & "alimgirbuton" & ChrW(34) & " class=" & ChrW(34) & "btn btn-default btn-xs dt-edit" & ChrW(34) & " style=" & ChrW(34) & "width: 32px; height: 36px;" & ChrW(34) & "><span class=" & ChrW(34) & "glyphicon glyphicon-option-vertical" & ChrW(34) & " style=" & ChrW(34) & "color: #CC3300; font-size: 16px;" & ChrW(34) & " aria-hidden=" & ChrW(34) & "true" & ChrW(34) & "></span></button>'},"
         kolonindex = kolonindex + 1
@@ -463,7 +460,6 @@ Public Class siparis
         Dim cmdc As New SqlClient.SqlCommand
         Dim readerc As SqlClient.SqlDataReader
 
-        Dim kayitsayisi As Integer = 0
         Dim ecekstr As String = ""
         Try
             If sqlserveradial = "" Then
@@ -915,7 +911,6 @@ Public Class siparis
             cmdc.CommandText = "Select * From STKBARKOD WITH(NOLOCK) WHERE STKBARKOD=@BARKOD"
             cmdc.Parameters.AddWithValue("@BARKOD", UCase(barkodkodack))
             Dim stokkodustr As String = ""
-            Dim stokkodfinish As String = ""
             readerc = cmdc.ExecuteReader()
             While (readerc.Read())
                 stokkodustr = readerc("STKBARSTKKOD").ToString()
@@ -984,8 +979,7 @@ Public Class siparis
     <WebMethod()>
     Public Shared Function StokKodAckAramaTamam(stkodlari As String) As String
         HttpContext.Current.Session("urungirisurunkod") = ""
-        Dim stokkodlar() As String
-        stokkodlar = stkodlari.Split(",")
+        Dim stokkodlar() As String = stkodlari.Split(",")
         Dim stokkodlist As List(Of String) = stokkodlar.ToList()
         Dim guncellemekayitsayac As Integer = 0
         Dim connc As New SqlClient.SqlConnection
@@ -1174,7 +1168,6 @@ Public Class siparis
                 cmdc.ExecuteNonQuery()
             End If
             If miktarintekmagaza1 = 0 And miktarintekmagaza2 = 0 And miktarintekmagaza3 = 0 And miktarintekmagaza4 = 0 And miktarintekmagaza5 = 0 Then
-                cmdc.Connection = connc
                 cmdc.CommandText = "DELETE FROM SIPARIS WHERE ID=@ID"
                 cmdc.ExecuteNonQuery()
                 connc.Close()

@@ -218,9 +218,7 @@ Public Class ayar
     End Sub
     Sub magazaoku(ByVal sira As Integer, ByVal magaza As String)
 
-        Dim words() As String = magaza.Split("-"c)
-        Dim result As List(Of String) = words.ToList()
-        For Each item As String In result
+        For Each item As String In magaza.Split("-"c)
             If sira = 1 Then
                 For i As Int32 = 0 To mgzlist1.Items.Count - 1
                     If mgzlist1.Items(i).Value = item Then
@@ -380,7 +378,6 @@ Public Class ayar
         mgzlist9.Items.Clear()
         mgzlist10.Items.Clear()
 
-        Dim kayit As Int32 = 0
         Dim oku As SqlDataReader
         Dim komut As New SqlClient.SqlCommand
         Dim baglanti As New SqlClient.SqlConnection
@@ -391,7 +388,6 @@ Public Class ayar
             komut.CommandText = "Select * From MGZ"
             oku = komut.ExecuteReader
             While oku.Read
-                kayit += 1
                 If oku("id").ToString = "1" Then mgz1.Text = oku("MGZ").ToString
                 If oku("id").ToString = "2" Then mgz2.Text = oku("MGZ").ToString
                 If oku("id").ToString = "3" Then mgz3.Text = oku("MGZ").ToString
