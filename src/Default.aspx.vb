@@ -38,7 +38,7 @@ Public Class _Default
         'Bu satırı her sayfaya kopyalayıp çağırmamız gerekiyor. Aks halde çerez kontrolu doğru çalışmaz.
         siparisadetyukle()
         menuayarla()
-        girisbilgi = ("<i class=" & Chr(34) & "fa fa-user fa-fw" & Chr(34) & " style=" & Chr(34) & "color: #ff6a00;" & Chr(34) & "></i>" + Request.Cookies("evimcerez")("user") + "<br />" + "<i class=" & Chr(34) & "fa fa-home fa-fw" & Chr(34) & " style=" & Chr(34) & "color: #ff6a00;" & Chr(34) & "></i>" + Request.Cookies("evimcerez")("mgzack"))
+        girisbilgi = ("<i class=" & ControlChars.Quote & "fa fa-user fa-fw" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>" + Request.Cookies("evimcerez")("user") + "<br />" + "<i class=" & ControlChars.Quote & "fa fa-home fa-fw" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>" + Request.Cookies("evimcerez")("mgzack"))
     End Sub
     Sub menuayarla()
         Dim sqlconn_kullanicikontrol As New SqlClient.SqlConnection
@@ -54,16 +54,16 @@ Public Class _Default
         sqlcmd_kullanicikontrol.Parameters.AddWithValue("@ID", If(Request.Cookies("evimcerez")("girisid"), ""))
         sqlreader_kullanicikontrol = sqlcmd_kullanicikontrol.ExecuteReader
         While sqlreader_kullanicikontrol.Read
-            menustr += " <li><a href=" & Chr(34) & "Default.aspx" & Chr(34) & "><i class=" & Chr(34) & "fa fa-home" & Chr(34) & " style=" & Chr(34) & "color: #ff6a00;" & Chr(34) & "></i>&nbsp;&nbsp;Ana Sayfa</a></li>"
+            menustr += " <li><a href=" & ControlChars.Quote & "Default.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "fa fa-home" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Ana Sayfa</a></li>"
             If (Mid(sqlreader_kullanicikontrol("YETKI").ToString, 1, 1) = "1") Then
-                menustr += " <li><a href=" & Chr(34) & "Siparis.aspx" & Chr(34) & "><i class=" & Chr(34) & "glyphicon glyphicon-shopping-cart" & Chr(34) & " style=" & Chr(34) & "color: #ff6a00;" & Chr(34) & "></i>&nbsp;&nbsp;Sipariş</a></li>"
+                menustr += " <li><a href=" & ControlChars.Quote & "Siparis.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "glyphicon glyphicon-shopping-cart" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Sipariş</a></li>"
             End If
             If (Mid(sqlreader_kullanicikontrol("YETKI").ToString, 2, 1) = "1") Then
-                menustr += "<li><a href=" & Chr(34) & "Satinalma.aspx" & Chr(34) & "><i class=" & Chr(34) & "glyphicon glyphicon-download" & Chr(34) & " style=" & Chr(34) & "color: #ff6a00;" & Chr(34) & "></i>&nbsp;&nbsp;Satınalma</a></li>"
-                menustr += "<li><a href=" & Chr(34) & "SatinalmaGenel.aspx" & Chr(34) & "><i class=" & Chr(34) & "glyphicon glyphicon-download" & Chr(34) & " style=" & Chr(34) & "color: #ff6a00;" & Chr(34) & "></i>&nbsp;&nbsp;Genel Satınalma</a></li>"
+                menustr += "<li><a href=" & ControlChars.Quote & "Satinalma.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "glyphicon glyphicon-download" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Satınalma</a></li>"
+                menustr += "<li><a href=" & ControlChars.Quote & "SatinalmaGenel.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "glyphicon glyphicon-download" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Genel Satınalma</a></li>"
             End If
             If (Mid(sqlreader_kullanicikontrol("YETKI").ToString, 3, 1) = "1") Then
-                menustr += "<li><a href=" & Chr(34) & "ayar.aspx" & Chr(34) & "><i class=" & Chr(34) & "glyphicon glyphicon-cog" & Chr(34) & " style=" & Chr(34) & "color: #ff6a00;" & Chr(34) & "></i>&nbsp;&nbsp;Ayarlar</a></li>"
+                menustr += "<li><a href=" & ControlChars.Quote & "ayar.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "glyphicon glyphicon-cog" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Ayarlar</a></li>"
             End If
             If (InStr(sqlreader_kullanicikontrol("MGZ").ToString, "-" + Request.Cookies("evimcerez")("mgz") + "-") > 0) Then
                 sqlreader_kullanicikontrol.Close()
@@ -133,7 +133,7 @@ Public Class _Default
                 result.Append(header)
 
                 For i As Integer = 0 To columns
-                    result.AppendFormat("{0}""{1}"":""{2}""", delim, colNames(i).ToString(), jsonmetin(Replace(objList(i).ToString, My.Resources.tirnak, "'")))
+                    result.AppendFormat("{0}""{1}"":""{2}""", delim, colNames(i), jsonmetin(Replace(objList(i).ToString, My.Resources.tirnak, "'")))
                     delim = ","
                 Next
 

@@ -261,7 +261,7 @@ Public Class Satinalma
                 rdr.GetValues(values)
                 jsonResult.Append(separator)
                 For x As Integer = 0 To numberOfColumns
-                    jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(Replace(values(x).ToString(), My.Resources.tirnak, "'")))
+                    jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x), jsonmetin(Replace(values(x).ToString(), My.Resources.tirnak, "'")))
                     innerSeparator = ","
                 Next
                 jsonResult.Append("}")
@@ -289,17 +289,17 @@ Public Class Satinalma
                 jsonResult.Append(separator)
                 For x As Integer = 0 To numberOfColumns
                     If columns(x) = "OZKOD1" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("1", values(x).ToString())))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x), jsonmetin(ozkodackbul("1", values(x).ToString())))
                     ElseIf columns(x) = "OZKOD2" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("2", values(x).ToString())))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x), jsonmetin(ozkodackbul("2", values(x).ToString())))
                     ElseIf columns(x) = "OZKOD3" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("3", values(x).ToString())))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x), jsonmetin(ozkodackbul("3", values(x).ToString())))
                     ElseIf columns(x) = "OZKOD4" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("4", values(x).ToString())))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x), jsonmetin(ozkodackbul("4", values(x).ToString())))
                     ElseIf columns(x) = "OZKOD5" Then
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(ozkodackbul("5", values(x).ToString())))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x), jsonmetin(ozkodackbul("5", values(x).ToString())))
                     Else
-                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x).ToString(), jsonmetin(Replace(values(x).ToString(), My.Resources.tirnak, "'")))
+                        jsonResult.AppendFormat("{0}""{1}"":""{2}""", innerSeparator, columns(x), jsonmetin(Replace(values(x).ToString(), My.Resources.tirnak, "'")))
                     End If
                     innerSeparator = ","
                 Next

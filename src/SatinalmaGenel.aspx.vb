@@ -265,7 +265,7 @@ Public Class SatinalmaGenel
                 rdr.GetValues(values)
                 rows_json.Append(cols_json)
                 For x = 0 To cols
-                    rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(Replace(values(x).ToString, My.Resources.tirnak, "'")))
+                    rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x), jsonmetin(Replace(values(x).ToString, My.Resources.tirnak, "'")))
                     col_json = ","
                 Next
                 rows_json.Append("}")
@@ -295,17 +295,17 @@ Public Class SatinalmaGenel
                 rows_json.Append(cols_json)
                 For x = 0 To cols
                     If colnames(x) = "OZKOD1" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("1", values(x).ToString)))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x), jsonmetin(ozkodackbul("1", values(x).ToString)))
                     ElseIf colnames(x) = "OZKOD2" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("2", values(x).ToString)))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x), jsonmetin(ozkodackbul("2", values(x).ToString)))
                     ElseIf colnames(x) = "OZKOD3" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("3", values(x).ToString)))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x), jsonmetin(ozkodackbul("3", values(x).ToString)))
                     ElseIf colnames(x) = "OZKOD4" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("4", values(x).ToString)))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x), jsonmetin(ozkodackbul("4", values(x).ToString)))
                     ElseIf colnames(x) = "OZKOD5" Then
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(ozkodackbul("5", values(x).ToString)))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x), jsonmetin(ozkodackbul("5", values(x).ToString)))
                     Else
-                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x).ToString, jsonmetin(Replace(values(x).ToString, My.Resources.tirnak, "'")))
+                        rows_json.AppendFormat("{0}""{1}"":""{2}""", col_json, colnames(x), jsonmetin(Replace(values(x).ToString, My.Resources.tirnak, "'")))
 
                     End If
 

@@ -57,8 +57,8 @@ Public Class siparis
             Call TableColonListYukle()
             Call ozelkodyukle()
         End If
-        girisbilgi = "<i class=" & ChrW(34) & "fa fa-user fa-fw" & ChrW(34) & " style=" & ChrW(34) & "color: #ff6a00;" & ChrW(34) & "></i>" & HttpContext.Current.Request.Cookies("evimcerez")("user") & "<br />" &
-            "<i class=" & ChrW(34) & "fa fa-home fa-fw" & ChrW(34) & " style=" & ChrW(34) & "color: #ff6a00;" & ChrW(34) & "></i>" & HttpContext.Current.Request.Cookies("evimcerez")("mgzack")
+        girisbilgi = "<i class=" & ControlChars.Quote & "fa fa-user fa-fw" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>" & HttpContext.Current.Request.Cookies("evimcerez")("user") & "<br />" &
+            "<i class=" & ControlChars.Quote & "fa fa-home fa-fw" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>" & HttpContext.Current.Request.Cookies("evimcerez")("mgzack")
         Try
             ordervalue(0) = ReadINI("sqlordersiparis-" & HttpContext.Current.Request.Cookies("evimcerez")("girisid"), "sqlorder0", HttpContext.Current.Server.MapPath("~") & "\setting.ini")
             ordervalue(1) = ReadINI("sqlordersiparis-" & HttpContext.Current.Request.Cookies("evimcerez")("girisid"), "sqlorder1", HttpContext.Current.Server.MapPath("~") & "\setting.ini")
@@ -98,19 +98,19 @@ Public Class siparis
                 Response.Redirect("Giris.aspx")
             End If
 
-            menustr = menustr & " <li><a href=" & ChrW(34) & "Default.aspx" & ChrW(34) & "><i class=" & ChrW(34) & "fa fa-home" & ChrW(34) & " style=" & ChrW(34) & "color: #ff6a00;" & ChrW(34) & "></i>&nbsp;&nbsp;Ana Sayfa</a></li>"
+            menustr = menustr & " <li><a href=" & ControlChars.Quote & "Default.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "fa fa-home" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Ana Sayfa</a></li>"
             If Mid(readerc("YETKI").ToString(), 1, 1) = "1" Then
-                menustr = menustr & " <li><a href=" & ChrW(34) & "Siparis.aspx" & ChrW(34) & "><i class=" & ChrW(34) & "glyphicon glyphicon-shopping-cart" & ChrW(34) & " style=" & ChrW(34) & "color: #ff6a00;" & ChrW(34) & "></i>&nbsp;&nbsp;Sipariş</a></li>"
+                menustr = menustr & " <li><a href=" & ControlChars.Quote & "Siparis.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "glyphicon glyphicon-shopping-cart" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Sipariş</a></li>"
             End If
             If Mid(readerc("YETKI").ToString(), 2, 1) = "1" Then
-                menustr = menustr & "<li><a href=" & ChrW(34) & "Satinalma.aspx" & ChrW(34) & "><i class=" & ChrW(34) & "glyphicon glyphicon-download" & ChrW(34) & " style=" & ChrW(34) & "color: #ff6a00;" & ChrW(34) & "></i>&nbsp;&nbsp;Satınalma</a></li>"
-                menustr = menustr & "<li><a href=" & ChrW(34) & "SatinalmaGenel.aspx" & ChrW(34) & "><i class=" & ChrW(34) & "glyphicon glyphicon-download" & ChrW(34) & " style=" & ChrW(34) & "color: #ff6a00;" & ChrW(34) & "></i>&nbsp;&nbsp;Genel Satınalma</a></li>"
+                menustr = menustr & "<li><a href=" & ControlChars.Quote & "Satinalma.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "glyphicon glyphicon-download" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Satınalma</a></li>"
+                menustr = menustr & "<li><a href=" & ControlChars.Quote & "SatinalmaGenel.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "glyphicon glyphicon-download" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Genel Satınalma</a></li>"
             End If
             If Mid(readerc("YETKI").ToString(), 3, 1) = "1" Then
-                menustr = menustr & "<li><a href=" & ChrW(34) & "ayar.aspx" & ChrW(34) & "><i class=" & ChrW(34) & "glyphicon glyphicon-cog" & ChrW(34) & " style=" & ChrW(34) & "color: #ff6a00;" & ChrW(34) & "></i>&nbsp;&nbsp;Ayarlar</a></li>"
+                menustr = menustr & "<li><a href=" & ControlChars.Quote & "ayar.aspx" & ControlChars.Quote & "><i class=" & ControlChars.Quote & "glyphicon glyphicon-cog" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #ff6a00;" & ControlChars.Quote & "></i>&nbsp;&nbsp;Ayarlar</a></li>"
             End If
             If Mid(readerc("YETKI").ToString(), 4, 1) = "1" Then
-                siparisisilmebutonu = "<div id=" & ChrW(34) & "siparissilbuton" & ChrW(34) & " class=" & ChrW(34) & "btn btn-danger" & ChrW(34) & " onclick=" & ChrW(34) & "siparissilbuttontamam()" & ChrW(34) & " style=" & ChrW(34) & "width: 100%" & ChrW(34) & ">Siparişi Sil</div>"
+                siparisisilmebutonu = "<div id=" & ControlChars.Quote & "siparissilbuton" & ControlChars.Quote & " class=" & ControlChars.Quote & "btn btn-danger" & ControlChars.Quote & " onclick=" & ControlChars.Quote & "siparissilbuttontamam()" & ControlChars.Quote & " style=" & ControlChars.Quote & "width: 100%" & ControlChars.Quote & ">Siparişi Sil</div>"
             End If
 
             If InStr(readerc("MGZ").ToString(), "-" & HttpContext.Current.Request.Cookies("evimcerez")("mgz") & "-") <= 0 Then
@@ -304,7 +304,7 @@ Public Class siparis
                 rdr.GetValues(rowValue) 'Get the RowValue based on ColumnCount
                 json.Append(ecekstr)
                 For j = 0 To columnCount
-                    json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(Replace(rowValue(j).ToString(), My.Resources.tirnak, "'")))
+                    json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j), jsonmetin(Replace(rowValue(j).ToString(), My.Resources.tirnak, "'")))
                     prefixstr = ","
                 Next
                 json.Append("}")
@@ -332,17 +332,17 @@ Public Class siparis
                 json.Append(ecekstr)
                 For j = 0 To columnCount
                     If column(j) = "OZKOD1" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("1", rowValue(j).ToString())))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j), jsonmetin(ozkodackbul("1", rowValue(j).ToString())))
                     ElseIf column(j) = "OZKOD2" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("2", rowValue(j).ToString())))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j), jsonmetin(ozkodackbul("2", rowValue(j).ToString())))
                     ElseIf column(j) = "OZKOD3" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("3", rowValue(j).ToString())))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j), jsonmetin(ozkodackbul("3", rowValue(j).ToString())))
                     ElseIf column(j) = "OZKOD4" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("4", rowValue(j).ToString())))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j), jsonmetin(ozkodackbul("4", rowValue(j).ToString())))
                     ElseIf column(j) = "OZKOD5" Then
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(ozkodackbul("5", rowValue(j).ToString())))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j), jsonmetin(ozkodackbul("5", rowValue(j).ToString())))
                     Else
-                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j).ToString(), jsonmetin(Replace(rowValue(j).ToString(), My.Resources.tirnak, "'")))
+                        json.AppendFormat("{0}""{1}"":""{2}""", prefixstr, column(j), jsonmetin(Replace(rowValue(j).ToString(), My.Resources.tirnak, "'")))
                     End If
                     prefixstr = ","
                 Next
@@ -359,7 +359,7 @@ Public Class siparis
         Dim kolonindex As Integer = 0
         Dim ecekstr As String = ""
         ecekstr = ecekstr & "{ title: '', data: 'NO' },"
-        ecekstr = ecekstr & "{ title: '', data: null, defaultContent: '<button type=" & ChrW(34) & "button" & ChrW(34) & " id=" & ChrW(34) & "alimgirbuton" & ChrW(34) & " class=" & ChrW(34) & "btn btn-default btn-xs dt-edit" & ChrW(34) & " style=" & ChrW(34) & "width: 32px; height: 36px;" & ChrW(34) & "><span class=" & ChrW(34) & "glyphicon glyphicon-option-vertical" & ChrW(34) & " style=" & ChrW(34) & "color: #CC3300; font-size: 16px;" & ChrW(34) & " aria-hidden=" & ChrW(34) & "true" & ChrW(34) & "></span></button>'},"
+        ecekstr = ecekstr & "{ title: '', data: null, defaultContent: '<button type=" & ControlChars.Quote & "button" & ControlChars.Quote & " id=" & ControlChars.Quote & "alimgirbuton" & ControlChars.Quote & " class=" & ControlChars.Quote & "btn btn-default btn-xs dt-edit" & ControlChars.Quote & " style=" & ControlChars.Quote & "width: 32px; height: 36px;" & ControlChars.Quote & "><span class=" & ControlChars.Quote & "glyphicon glyphicon-option-vertical" & ControlChars.Quote & " style=" & ControlChars.Quote & "color: #CC3300; font-size: 16px;" & ControlChars.Quote & " aria-hidden=" & ControlChars.Quote & "true" & ControlChars.Quote & "></span></button>'},"
         kolonindex = kolonindex + 1
         colonindexstr(1) = kolonindex
 
