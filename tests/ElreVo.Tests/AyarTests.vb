@@ -1,10 +1,10 @@
 Imports Xunit
 
-' J16: the administrator's settings page.
+' The administrator's settings page.
 Public Class AyarTests
 
     <Fact>
-    Public Sub J16_Ayarlar_kaydedilir_geri_okunur_ve_yeni_kullanici_girer()
+    Public Sub Ayarlar_kaydedilir_geri_okunur_ve_yeni_kullanici_girer()
         Dim s = YoneticiAyarda()
         Assert.Equal("ok", s.Cagir("Satinalma.aspx", "texaramatemizle"))
         Dim sayfa = s.Getir("ayar.aspx")
@@ -32,7 +32,7 @@ Public Class AyarTests
     End Sub
 
     <Fact>
-    Public Sub J16_Bos_magazadan_sonraki_magaza_numarasiyla_kaydedilir_hata_kullanicilari_silmez()
+    Public Sub Bos_magazadan_sonraki_magaza_numarasiyla_kaydedilir_hata_kullanicilari_silmez()
         Dim s = YoneticiAyarda()
         s.Gonder("ayar.aspx", s.Getir("ayar.aspx"), "kaydetButton", New Dictionary(Of String, String) From {{"mgz2", ""}, {"mgz3", "DEPO"}})
         Dim sayfa = s.Getir("ayar.aspx")
@@ -47,7 +47,7 @@ Public Class AyarTests
     End Sub
 
     <Fact>
-    Public Sub J16_Yonetici_oturumu_olmadan_ya_da_yetki3_olmadan_ayarlara_girilmez()
+    Public Sub Yonetici_oturumu_olmadan_ya_da_yetki3_olmadan_ayarlara_girilmez()
         Dim s = Site.Girisli("YONETICI", "1234")
         s.Getir("ayar.aspx")
         Assert.EndsWith("/ayargiris.aspx", s.SonAdres)

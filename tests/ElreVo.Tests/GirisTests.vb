@@ -1,10 +1,10 @@
 Imports Xunit
 
-' J1-J6 and J15: logging in and out, the home page and its product searches, the administrator's login.
+' Logging in and out, the home page and its product searches, the administrator's login.
 Public Class GirisTests
 
     <Fact>
-    Public Sub J1_Giris_dogru_sifre_ve_magaza_ile_ana_sayfaya_gider()
+    Public Sub Giris_dogru_sifre_ve_magaza_ile_ana_sayfaya_gider()
         Dim s As New Site()
         s.GirisYap("YONETICI", "1234", "1")
         Assert.EndsWith("/Default.aspx", s.SonAdres)
@@ -15,7 +15,7 @@ Public Class GirisTests
     End Sub
 
     <Fact>
-    Public Sub J1_Giris_yanlis_sifre_ya_da_yetkisiz_magaza_sayfada_kalir()
+    Public Sub Giris_yanlis_sifre_ya_da_yetkisiz_magaza_sayfada_kalir()
         Dim s As New Site()
         Assert.Contains("hatalı", s.GirisYap("YONETICI", "yanlis", "1"))
         Assert.EndsWith("/Giris.aspx", s.SonAdres)
@@ -24,7 +24,7 @@ Public Class GirisTests
     End Sub
 
     <Fact>
-    Public Sub J1_Imzasiz_ya_da_degistirilmis_cerez_giris_sayilmaz()
+    Public Sub Imzasiz_ya_da_degistirilmis_cerez_giris_sayilmaz()
         Dim s = Site.Girisli("YONETICI", "1234")
         Assert.Equal("ok", s.Cagir("Default.aspx", "menseitamam", "GD004", "IT-İTALYA"))
         Dim imzali = s.Cerezler.GetCookies(New Uri(Site.Adres))("evimcerez").Value
@@ -39,7 +39,7 @@ Public Class GirisTests
     End Sub
 
     <Fact>
-    Public Sub J2_Cikis_cerezi_siler_ve_girise_doner()
+    Public Sub Cikis_cerezi_siler_ve_girise_doner()
         Dim s = Site.Girisli("YONETICI", "1234")
         s.Getir("Cikis.aspx")
         Assert.EndsWith("/Giris.aspx", s.SonAdres)
@@ -48,7 +48,7 @@ Public Class GirisTests
     End Sub
 
     <Fact>
-    Public Sub J3_Ana_sayfa_menu_kullanici_magaza_ve_toplamlari_gosterir()
+    Public Sub Ana_sayfa_menu_kullanici_magaza_ve_toplamlari_gosterir()
         Dim s = Site.Girisli("YONETICI", "1234")
         Dim sayfa = s.Getir("Default.aspx")
         For Each bag In {"Siparis.aspx", "Satinalma.aspx", "SatinalmaGenel.aspx", "ayar.aspx"}
@@ -61,7 +61,7 @@ Public Class GirisTests
     End Sub
 
     <Fact>
-    Public Sub J3_Girissiz_ziyaretci_girise_gider_android_telefon_indirme_baglantisini_gorur()
+    Public Sub Girissiz_ziyaretci_girise_gider_android_telefon_indirme_baglantisini_gorur()
         Dim s As New Site()
         s.Getir("Default.aspx")
         Assert.EndsWith("/Giris.aspx", s.SonAdres)
@@ -74,7 +74,7 @@ Public Class GirisTests
     End Sub
 
     <Fact>
-    Public Sub J4_Urun_barkod_kod_ad_ve_ad_parcalariyla_bulunur()
+    Public Sub Urun_barkod_kod_ad_ve_ad_parcalariyla_bulunur()
         Dim s = Site.Girisli("YONETICI", "1234")
         Dim barkod = Site.Satirlar(s.Cagir("Default.aspx", "BarkodKodAckAramaData", "8690000000017"))
         Assert.Single(barkod)
@@ -93,7 +93,7 @@ Public Class GirisTests
     End Sub
 
     <Fact>
-    Public Sub J5_Fiyati_degisen_urunler_listelenir()
+    Public Sub Fiyati_degisen_urunler_listelenir()
         Dim s = Site.Girisli("YONETICI", "1234")
         Dim satirlar = Site.Satirlar(s.Cagir("Default.aspx", "fiyatdegisAramaData"))
         Assert.Equal({"GD001", "TM001"}, satirlar.Select(Function(r) r("STKKOD")))
@@ -102,7 +102,7 @@ Public Class GirisTests
     End Sub
 
     <Fact>
-    Public Sub J6_Mensei_kaydedilir_ve_yeni_aramada_gorunur()
+    Public Sub Mensei_kaydedilir_ve_yeni_aramada_gorunur()
         Dim s = Site.Girisli("YONETICI", "1234")
         Assert.Equal("ok", s.Cagir("Default.aspx", "menseitamam", "GD004", "TR\34-İSTANBUL"))
         Assert.Equal("TR\34", Site.Satirlar(s.Cagir("Default.aspx", "BarkodKodAckAramaData", "8690000000048"))(0)("STKDISMENSEI"))
@@ -111,7 +111,7 @@ Public Class GirisTests
     End Sub
 
     <Fact>
-    Public Sub J15_Yonetici_girisi_ilk_kullanicinin_sifresiyle_ayarlara_gider()
+    Public Sub Yonetici_girisi_ilk_kullanicinin_sifresiyle_ayarlara_gider()
         Dim s = Site.Girisli("YONETICI", "1234")
         Dim sayfa = s.Getir("ayargiris.aspx")
         sayfa = s.Gonder("ayargiris.aspx", sayfa, "Button1", New Dictionary(Of String, String) From {{"password", "yanlis"}})

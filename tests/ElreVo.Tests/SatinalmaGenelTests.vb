@@ -1,6 +1,6 @@
 Imports Xunit
 
-' J14 (and J12 there): the general purchase list ALIM.
+' The general purchase list ALIM, with its purchase history.
 Public Class SatinalmaGenelTests
     Private Const Tumu As String = "00- Tümü"
 
@@ -16,7 +16,7 @@ Public Class SatinalmaGenelTests
     End Function
 
     <Fact>
-    Public Sub J14_Genel_liste_urun_ekleme_alim_durumlari_ve_filtreler()
+    Public Sub Genel_liste_urun_ekleme_alim_durumlari_ve_filtreler()
         Dim s = BosListe()
         Assert.Equal("ok", s.Cagir("SatinalmaGenel.aspx", "StokKodAckAramaTamam", "TM002,YOK999,GD004"))
         Dim eklenen = Liste(s, "SatinalmaGenel.aspx")
@@ -40,7 +40,7 @@ Public Class SatinalmaGenelTests
     End Sub
 
     <Fact>
-    Public Sub J14_Magazalarin_siparis_ettigi_urun_eklenince_siparis_alindi_olur()
+    Public Sub Magazalarin_siparis_ettigi_urun_eklenince_siparis_alindi_olur()
         Dim s = BosListe()
         s.Cagir("Siparis.aspx", "StokKodAckAramaTamam", "GD001")
         Assert.Equal("0", Satir(s, "Siparis.aspx", "GD001")("DRM"))
@@ -51,7 +51,7 @@ Public Class SatinalmaGenelTests
     End Sub
 
     <Fact>
-    Public Sub J14_Kolon_secimi_genel_sayfaya_kaydedilir_satinalmayi_degistirmez()
+    Public Sub Kolon_secimi_genel_sayfaya_kaydedilir_satinalmayi_degistirmez()
         Dim s = Site.Girisli("YONETICI", "1234")
         Dim sayfa = s.Gonder("SatinalmaGenel.aspx", s.Getir("SatinalmaGenel.aspx"), "TableColonAyarTamamButon", New Dictionary(Of String, String) From {{"tablecolonlist$2", Nothing}})
         Assert.EndsWith("/SatinalmaGenel.aspx", s.SonAdres)

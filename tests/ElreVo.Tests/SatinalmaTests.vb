@@ -1,6 +1,6 @@
 Imports Xunit
 
-' J10-J13: the buyer's purchase list of the stores' orders.
+' The buyer's purchase list of the stores' orders.
 Public Class SatinalmaTests
     Private Const Tumu As String = "00- Tümü"
 
@@ -21,7 +21,7 @@ Public Class SatinalmaTests
     End Function
 
     <Fact>
-    Public Sub J10_Filtreler_magaza_yeni_ve_siparis_urunlerini_ayirir()
+    Public Sub Filtreler_magaza_yeni_ve_siparis_urunlerini_ayirir()
         Dim s = HazirListe()
         Assert.Equal({"GD001", "TM001", "GD003"}, Kodlar(s))
         Assert.Equal("ok", s.Cagir("Satinalma.aspx", "aramatamamclick", Tumu, Tumu, Tumu, Tumu, Tumu, "false", "false", "false", "2"))
@@ -37,7 +37,7 @@ Public Class SatinalmaTests
     End Sub
 
     <Fact>
-    Public Sub J10_Siralama_ve_kolonlar_satinalma_sayfasina_kaydedilir()
+    Public Sub Siralama_ve_kolonlar_satinalma_sayfasina_kaydedilir()
         Dim s = HazirListe()
         Assert.Equal("ok", s.Cagir("Satinalma.aspx", "SiralamaSql", "3", "", "", "", "2"))
         Assert.Equal({"GD003", "TM001", "GD001"}, Kodlar(s))
@@ -48,7 +48,7 @@ Public Class SatinalmaTests
     End Sub
 
     <Fact>
-    Public Sub J11_Satir_alim_miktari_durumlari_ozel_kod3_ve_silme()
+    Public Sub Satir_alim_miktari_durumlari_ozel_kod3_ve_silme()
         Dim s = HazirListe()
         Dim id = Satir(s, "Satinalma.aspx", "GD001")("ID")
         Assert.Equal("ok", s.Cagir("Satinalma.aspx", "SaveData", "7", id))
@@ -67,7 +67,7 @@ Public Class SatinalmaTests
     End Sub
 
     <Fact>
-    Public Sub J11_Tum_satirlar_alinir_bitirilir_ve_alinanlar_silinir()
+    Public Sub Tum_satirlar_alinir_bitirilir_ve_alinanlar_silinir()
         Dim s = HazirListe()
         Assert.Equal("ok", s.Cagir("Satinalma.aspx", "TumAlimTamamdegil"))
         Assert.All(Liste(s, "Satinalma.aspx"), Sub(r) Assert.Equal("0", r("DRM")))
@@ -84,7 +84,7 @@ Public Class SatinalmaTests
     End Sub
 
     <Fact>
-    Public Sub J12_Alis_gecmisi_ve_stok_toplamlari()
+    Public Sub Alis_gecmisi_ve_stok_toplamlari()
         Dim s = Site.Girisli("YONETICI", "1234")
         Dim gecmis = s.Cagir("Satinalma.aspx", "satinalmayukle", "gd001")
         Assert.Contains("Giren: 100,00", gecmis)
@@ -100,7 +100,7 @@ Public Class SatinalmaTests
     End Sub
 
     <Fact>
-    Public Sub J13_Muhasebedeki_urun_ve_muhasebede_olmayan_yeni_urun_eklenir()
+    Public Sub Muhasebedeki_urun_ve_muhasebede_olmayan_yeni_urun_eklenir()
         Dim s = Site.Girisli("YONETICI", "1234")
         SiparisleriSil(s)
         Assert.StartsWith("<tek>var,GD002,", s.Cagir("Satinalma.aspx", "BarkodKodAckAramaData", "8690000000024"))

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' J7-J9: the stores' order page.
+' The stores' order page.
 Public Class SiparisTests
     Private Const Tumu As String = "00- Tümü"
 
@@ -14,7 +14,7 @@ Public Class SiparisTests
     End Function
 
     <Fact>
-    Public Sub J7_Filtreler_ozel_kod_magaza_ve_alinmayan_satirlari_ayirir()
+    Public Sub Filtreler_ozel_kod_magaza_ve_alinmayan_satirlari_ayirir()
         Dim s = HazirListe()
         Assert.Equal("ok", s.Cagir("Siparis.aspx", "aramatamamclick", "2", Tumu, Tumu, Tumu, Tumu, "false", ""))
         Dim satirlar = Liste(s, "Siparis.aspx")
@@ -30,7 +30,7 @@ Public Class SiparisTests
     End Sub
 
     <Fact>
-    Public Sub J7_Siralama_secilen_alanlara_gore_yapilir_ve_sayfada_secili_kalir()
+    Public Sub Siralama_secilen_alanlara_gore_yapilir_ve_sayfada_secili_kalir()
         Dim s = HazirListe()
         Assert.Equal("ok", s.Cagir("Siparis.aspx", "SiralamaSql", "2", "", "", "", "2"))
         Assert.Equal({"TM001", "GD001"}, Liste(s, "Siparis.aspx").Select(Function(r) r("KOD")))
@@ -41,7 +41,7 @@ Public Class SiparisTests
     End Sub
 
     <Fact>
-    Public Sub J7_Kolon_secimi_kullaniciya_kaydedilir()
+    Public Sub Kolon_secimi_kullaniciya_kaydedilir()
         Dim s = Site.Girisli("YONETICI", "1234")
         Dim sayfa = s.Getir("Siparis.aspx")
         Assert.Contains("data: 'CINSI'", sayfa)
@@ -53,7 +53,7 @@ Public Class SiparisTests
     End Sub
 
     <Fact>
-    Public Sub J8_Urun_aranir_secilenler_magazanin_siparisine_eklenir()
+    Public Sub Urun_aranir_secilenler_magazanin_siparisine_eklenir()
         Dim s = Site.Girisli("YONETICI", "1234")
         SiparisleriSil(s)
         Assert.Equal("<tek>var,GD002,ŞEKER TOZ 5 KG,0,", s.Cagir("Siparis.aspx", "BarkodKodAckAramaData", "8690000000024"))
@@ -72,7 +72,7 @@ Public Class SiparisTests
     End Sub
 
     <Fact>
-    Public Sub J9_Miktar_ve_aciklama_magazaya_yazilir_sil_butonu_yetki4_ile()
+    Public Sub Miktar_ve_aciklama_magazaya_yazilir_sil_butonu_yetki4_ile()
         Dim s = HazirListe()
         Dim id = Satir(s, "Siparis.aspx", "GD001")("ID")
         Assert.Equal("ok", s.Cagir("Siparis.aspx", "SaveData", "4", "kapıya ""acil""", id))
@@ -89,7 +89,7 @@ Public Class SiparisTests
     End Sub
 
     <Fact>
-    Public Sub J9_Silme_magazanin_miktarini_siler_satir_baska_magaza_yoksa_gider()
+    Public Sub Silme_magazanin_miktarini_siler_satir_baska_magaza_yoksa_gider()
         Dim s = HazirListe()
         Dim kasa = Kasa2()
         Assert.Equal("ok", kasa.Cagir("Siparis.aspx", "StokKodAckAramaTamam", "TM001"))
